@@ -1,0 +1,50 @@
+Imports System.IO
+Imports System.Security
+Imports System.Security.Cryptography
+Imports System.Text
+
+Namespace Encryption
+Public Class ASCII
+
+    Private key() As Byte = System.Text.Encoding.ASCII.GetBytes("REPLACE-WITH-24-BYTE-KEY")
+
+    Private iv() As Byte = {65, 110, 68, 26, 69, 178, 200, 219}
+
+    Public Function Encrypt(ByVal plainText As String) As String
+        Dim Encryptor As ICryptoTransform
+        Dim cs As CryptoStream
+        Dim asciiEncoding As New ASCIIEncoding
+        Dim inputInBytes() As Byte = asciiEncoding.GetBytes(plainText)
+        Dim desProvider As New TripleDESCryptoServiceProvider
+        Encryptor = desProvider.CreateEncryptor(key, iv)
+        Dim ms As New MemoryStream()
+        cs = New CryptoStream(ms, Encryptor, CryptoStreamMode.Write)
+        cs.Write(inputInBytes, 0, inputInBytes.Length)
+        cs.FlushFinalBlock()
+        ms.Position = 0
+        Dim outputBytes(CInt(ms.Length - 1)) As Byte
+        ms.Read(outputBytes, 0, CInt(ms.Length))
+        cs.Close()
+        Return Convert.ToBase64String(outputBytes)
+    End Function
+
+    Public Function Decrypt(ByVal S As String) As String
+        Dim Decryptor As ICryptoTransform
+        Dim cs As CryptoStream
+        Dim inputInBytes() As Byte = Convert.FromBase64String(S)
+        Dim desProvider As New TripleDESCryptoServiceProvider
+        Decryptor = desProvider.CreateDecryptor(key, iv)
+        Dim ms As New MemoryStream()
+        cs = New CryptoStream(ms, Decryptor, CryptoStreamMode.Write)
+        cs.Write(inputInBytes, 0, inputInBytes.Length)
+        cs.FlushFinalBlock()
+        ms.Position = 0
+        Dim outputBytes(CInt(ms.Length - 1)) As Byte
+        ms.Read(outputBytes, 0, CInt(ms.Length))
+        cs.Close()
+        Dim utf8 As New System.Text.UTF8Encoding
+        Return utf8.GetString(outputBytes)
+    End Function
+
+End Class
+End Namespace
