@@ -1,14 +1,21 @@
 Imports System.Text.StringBuilder
 
+Namespace Text
 Public Class StringBuilder
   Private S As System.Text.StringBuilder
   Private Delimeter As String
+  Private SkipEmpty As Boolean
 
-  Public Sub New(Optional ByVal Delimeter As String = "", Optional ByVal Capacity As Integer = 100)
+  ''' <summary>
+  ''' With SkipEmpty, an empty item adds neither text nor delimiter.
+  ''' </summary>
+  Public Sub New(Optional ByVal Delimeter As String = "", Optional ByVal Capacity As Integer = 100, Optional ByVal SkipEmpty As Boolean = False)
     S = New System.Text.StringBuilder(Capacity)
     Me.Delimeter = Delimeter
+    Me.SkipEmpty = SkipEmpty
   End Sub
   Public Sub Append(ByVal Text As String)
+    If SkipEmpty AndAlso String.IsNullOrEmpty(Text) Then Exit Sub
     ' The delimiter only goes between items: "a", "b" with "," gives "a,b". An empty first item
     ' leaves Length at 0, so the next item gets no delimiter.
     If S.Length > 0 Then S.Append(Me.Delimeter)
@@ -22,3 +29,4 @@ Public Class StringBuilder
   End Function
 
 End Class
+End Namespace

@@ -11,7 +11,7 @@ Partial Public Class Canvas2
 #Region " Properties "
 
     Private WithEvents FrmToolbox As ToolboxForm
-    Private _PenState As DrawablePicture.PenStates = DrawablePicture.PenStates.Text
+    Private _PenState As DrawablePicture.PenStates = DrawablePicture.PenStates.comment
     ''' <summary>
     ''' Reload, crop, blur, magnify and the layer menu all treat Drawables(0) as the background
     ''' screenshot. Nothing else may be placed at index 0.
@@ -38,9 +38,9 @@ Partial Public Class Canvas2
                     Me.PBCanvas.Cursor = SydaRa.Forms.Library.LoadCursor(Me.GetType.Assembly, "pen.cur")
                 Case DrawablePicture.PenStates.Marquee
                     Me.PBCanvas.Cursor = SydaRa.Forms.Library.LoadCursor(Me.GetType.Assembly, "cross.cur")
-                Case DrawablePicture.PenStates.Text
+                Case DrawablePicture.PenStates.comment
                     Me.PBCanvas.Cursor = SydaRa.Forms.Library.LoadCursor(Me.GetType.Assembly, "text2.cur")
-                Case DrawablePicture.PenStates.Magnify
+                Case DrawablePicture.PenStates.zoom
                     Me.PBCanvas.Cursor = SydaRa.Forms.Library.LoadCursor(Me.GetType.Assembly, "magnify.cur")
                 Case Else
                     Me.PBCanvas.Cursor = Cursors.Default
@@ -71,11 +71,11 @@ Partial Public Class Canvas2
     ''' </summary>
     Private Sub SetCursor(ByVal State As DrawablePicture.DrawableState)
         Select Case State
-            Case DrawablePicture.DrawableState.Move
+            Case DrawablePicture.DrawableState.dragging
                 Cursor.Current = Cursors.Hand
-            Case DrawablePicture.DrawableState.DraggingTopLeft, DrawablePicture.DrawableState.DraggingBottomRight
+            Case DrawablePicture.DrawableState.scaletl, DrawablePicture.DrawableState.scalebr
                 Cursor.Current = Cursors.SizeNWSE
-            Case DrawablePicture.DrawableState.DraggingTopRight, DrawablePicture.DrawableState.DraggingBottomLeft
+            Case DrawablePicture.DrawableState.scaletr, DrawablePicture.DrawableState.scalebl
                 Cursor.Current = Cursors.SizeNESW
             Case Else
                 ' Reassigning the same value reruns the setter, which restores the cursor of the
@@ -148,29 +148,6 @@ Partial Public Class Canvas2
         ' do not reach it. Reload and SaveToDisk use it.
         Me.OriginalImage = DirectCast(ScreenShot.Clone, Image)
 
-        Try
-            Dim ToolSetting As String = Main.Settings.GetSetting(ScreenGrabSettings.Keys.DefaultTool)
-            If ToolSetting <> "" Then
-                Try
-                    ' If parsing fails, the current tool is kept and the error is traced.
-                    Me.PenState = CType([Enum].Parse(GetType(DrawablePicture.PenStates), ToolSetting), DrawablePicture.PenStates)
-                Catch Ex As Exception
-                    Trace.WriteLine("Could not load penstate '" & ToolSetting & "': " & Ex.ToString)
-                End Try
-            Else
-                Me.PenState = DrawablePicture.PenStates.Text
-            End If
-
-        Catch Ex As Exception
-            Trace.WriteLine(Ex.ToString)
-        End Try
-
-        If ToBoolean(Main.Settings.GetSetting(ScreenGrabSettings.Keys.DisplayFullWindow)) = True Then
-            Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
-        Else
-            Me.FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
-        End If
-
         Me.Pic = New DrawablePicture()
         Dim Img As New DrawableImg(ScreenShot, True)
         Img.IsSelectable = False
@@ -188,6 +165,29 @@ Partial Public Class Canvas2
     End Sub
 
     Public Sub UpdateSettings()
+        Try
+            Dim ToolSetting As String = Main.Settings.GetSetting(ScreenGrabSettings.Keys.DefaultTool)
+            If ToolSetting <> "" Then
+                Try
+                    ' If parsing fails, the current tool is kept and the error is traced.
+                    Me.PenState = CType([Enum].Parse(GetType(DrawablePicture.PenStates), ToolSetting), DrawablePicture.PenStates)
+                Catch Ex As Exception
+                    Trace.WriteLine("Could not load penstate '" & ToolSetting & "': " & Ex.ToString)
+                End Try
+            Else
+                Me.PenState = DrawablePicture.PenStates.comment
+            End If
+
+        Catch Ex As Exception
+            Trace.WriteLine(Ex.ToString)
+        End Try
+
+        If ToBoolean(Main.Settings.GetSetting(ScreenGrabSettings.Keys.DisplayFullWindow)) = True Then
+            Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
+        Else
+            Me.FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
+        End If
+
         Try
             Dim ShowBorder As Boolean
             Dim ShowBorderSetting As String = Main.Settings.GetSetting(ScreenGrabSettings.Keys.ShowBorder)
@@ -380,10 +380,10 @@ Partial Public Class Canvas2
                         ' Nothing, the next assignment throws into the Catch below, and no drag
                         ' starts.
                         Select Case Me.PenState
-                            Case DrawablePicture.PenStates.Text
+                            Case DrawablePicture.PenStates.comment
                                 ' The item starts at zero size at the press point, and
                                 ' DraggingBottomRight makes the drag grow it from there.
-                                D = New DrawableComment("[double click to edit text]", e.X, e.Y, e.X, e.Y)
+                                D = New DrawableComment("[double click to edit text]", e.X, e.Y, e.X, e.Y, Color.Black.ToArgb)
                                 DirectCast(D, DrawableComment).CommentType = Me.DefaultCommentType
 
                                 Dim NewFont As Font
@@ -412,12 +412,12 @@ Partial Public Class Canvas2
                                 D = New DrawableMarquee(e.X, e.Y, e.X, e.Y)
                                 DirectCast(D, DrawableMarquee).SelectionType = Me.DefaultSelectionType
                             Case DrawablePicture.PenStates.Pen
-                                D = New DrawablePen(e.X, e.Y, e.X, e.Y)
-                            Case DrawablePicture.PenStates.Magnify
+                                D = New DrawablePen(e.X, e.Y, e.X, e.Y, Color.Red.ToArgb)
+                            Case DrawablePicture.PenStates.zoom
                                 D = New DrawableZoom(e.X, e.Y, e.X, e.Y)
                         End Select
 
-                        D.CurrentState = DrawablePicture.DrawableState.DraggingBottomRight
+                        D.CurrentState = DrawablePicture.DrawableState.scalebr
 
                         Pic.Add(D)
                         Pic.SelectedDrawable = D
@@ -487,7 +487,7 @@ Partial Public Class Canvas2
             End If
             If Not D Is Nothing Then
                 D.NormalizeBounds()
-                D.CurrentState = DrawablePicture.DrawableState.Selected
+                D.CurrentState = DrawablePicture.DrawableState.none
 
                 If D.GetType Is GetType(DrawableZoom) Then
                     ' The magnifier is computed once, after the ellipse has its final bounds.
@@ -821,8 +821,8 @@ Partial Public Class Canvas2
             End If
 
             Me.MIMarquee.Checked = (Me.PenState = DrawablePicture.PenStates.Marquee)
-            Me.MIZoom.Checked = (Me.PenState = DrawablePicture.PenStates.Magnify)
-            Me.MIDraw.Checked = (Me.PenState = DrawablePicture.PenStates.Text)
+            Me.MIZoom.Checked = (Me.PenState = DrawablePicture.PenStates.zoom)
+            Me.MIDraw.Checked = (Me.PenState = DrawablePicture.PenStates.comment)
             Me.MIPen.Checked = (Me.PenState = DrawablePicture.PenStates.Pen)
 
         Catch Ex As Exception
@@ -945,7 +945,7 @@ Partial Public Class Canvas2
     End Sub
 
     Private Sub MIDraw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MIDraw.Click
-        Me.PenState = DrawablePicture.PenStates.Text
+        Me.PenState = DrawablePicture.PenStates.comment
     End Sub
 
     Private Sub MICrop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MIMarquee.Click
@@ -1401,7 +1401,7 @@ Partial Public Class Canvas2
 #Region " Magnify Menu "
 
     Private Sub MIZoom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MIZoom.Click
-        Me.PenState = DrawablePicture.PenStates.Magnify
+        Me.PenState = DrawablePicture.PenStates.zoom
     End Sub
 
     Private Sub MIZoomLevel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MIZoom150.Click, MiZoom200.Click, MiZoom300.Click, MiZoom500.Click

@@ -1,14 +1,14 @@
-Imports SydaRa.IO
 Imports SydaRa.IO.Trace
 Imports SydaRa.Graphics.Drawable
 
 Module Main
 
-    Public WithEvents FileTrace As FileTraceListener
+    Public WithEvents FileTrace As HTMLTraceListener
     Public FrmSystemTray As SystemTrayForm
     Private WithEvents Keyboard As KeyboardListener
     Public ApplicationTitle As String = "SydaRa Screen Grabber"
     Public Settings As New ScreenGrabSettings
+    Public RegistryPath As String = "ScreenGrabber"
 
 
     <STAThread()> Public Sub Main()
@@ -151,7 +151,7 @@ Module Main
     Public Function CheckLicense(ByVal ShowPrompt As Boolean) As Boolean
         Dim Lv As New LicenseValidator
         Lv.ExpectedLicensedTo = Settings.GetSetting(ScreenGrabSettings.Keys.LicensedTo)
-        Dim Reg As New SydaRa.RegistryEditor("ScreenGrabber")
+        Dim Reg As New SydaRa.RegistryEditor(RegistryPath)
         Try
             Dim strLicense As String = Reg.GetKey(Lv.RegistryKey)
             Lv.Validate(strLicense)
@@ -193,7 +193,7 @@ Module Main
             If Not di.Exists Then di.Create()
             Dim FilePath As String = System.IO.Path.Combine(di.FullName, "ScreenGrabberLog.txt")
             ' LogFull is raised once the log reaches this limit.
-            FileTrace = New FileTraceListener(FilePath, 1000000)
+            FileTrace = New HTMLTraceListener(FilePath, 1000000)
             Trace.Listeners.Add(FileTrace)
             ' Header marking each session with its date and version.
             Trace.WriteLine(vbCrLf & "--" & Date.Now.ToString("d MMM yyyy") & ", SG v" & Application.ProductVersion.ToString)
@@ -322,7 +322,11 @@ Module Main
 
     Public Sub OnSettingsChanged()
         'Update all the current image frames, with regard to whether the canvas should be displayed full image or not
-
+        Dim Forms(Application.OpenForms.Count - 1) As Form
+        CType(Application.OpenForms, ICollection).CopyTo(Forms, 0)
+        For Each Frm As Form In Forms
+            If TypeOf Frm Is Canvas2 Then DirectCast(Frm, Canvas2).UpdateSettings()
+        Next
     End Sub
 
 End Module

@@ -56,13 +56,13 @@ Public Class SettingsForm
                         ' a parsed value outside these four cases, no tool button is checked.
                         Dim defaultPenState As SydaRa.Graphics.Drawable.DrawablePicture.PenStates = CType([Enum].Parse(GetType(SydaRa.Graphics.Drawable.DrawablePicture.PenStates), defaultPenStateString), SydaRa.Graphics.Drawable.DrawablePicture.PenStates)
                         Select Case defaultPenState
-                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Crop
+                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.marquee
                                 Me.RadCropTool.Checked = True
-                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Text
+                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.comment
                                 Me.RadCommentTool.Checked = True
-                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Draw
+                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.pen
                                 Me.RadPenTool.Checked = True
-                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Magnifier
+                            Case SydaRa.Graphics.Drawable.DrawablePicture.PenStates.zoom
                                 Me.RadZoomTool.Checked = True
                         End Select
                     Catch ex As Exception
@@ -117,13 +117,13 @@ Public Class SettingsForm
                 ' If no tool button is checked, DefaultTool is not written and the stored value is
                 ' kept.
                 If Me.RadCommentTool.Checked Then
-                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Text)
+                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.comment)
                 ElseIf Me.RadCropTool.Checked Then
-                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Crop)
+                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.marquee)
                 ElseIf Me.RadPenTool.Checked Then
-                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Draw)
+                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.pen)
                 ElseIf Me.RadZoomTool.Checked Then
-                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Magnifier)
+                    .SetSetting(ScreenGrabSettings.Keys.DefaultTool, SydaRa.Graphics.Drawable.DrawablePicture.PenStates.zoom)
                 End If
                 Dim fontData As SydaRa.Graphics.Serializable.SerializableFont = New SydaRa.Graphics.Serializable.SerializableFont(Me.LblFont.Font)
                 Dim xmlNode As Xml.XmlElement

@@ -13,12 +13,12 @@ Partial Public Class ToolboxForm
         MyBase.Dispose(disposing)
     End Sub
 
-    Friend WithEvents BtnMarquee As SydaRa.Graphics.ToolBarButton
-    Friend WithEvents BtnComment As SydaRa.Graphics.ToolBarButton
-    Friend WithEvents BtnPen As SydaRa.Graphics.ToolBarButton
-    Friend WithEvents BtnUndo As SydaRa.Graphics.ToolBarButton
-    Friend WithEvents BtnDelete As SydaRa.Graphics.ToolBarButton
-    Friend WithEvents BtnZoom As SydaRa.Graphics.ToolBarButton
+    Friend WithEvents BtnMarquee As SydaRa.Forms.Controls.RolloverButton
+    Friend WithEvents BtnComment As SydaRa.Forms.Controls.RolloverButton
+    Friend WithEvents BtnPen As SydaRa.Forms.Controls.RolloverButton
+    Friend WithEvents BtnUndo As SydaRa.Forms.Controls.RolloverButton
+    Friend WithEvents BtnDelete As SydaRa.Forms.Controls.RolloverButton
+    Friend WithEvents BtnZoom As SydaRa.Forms.Controls.RolloverButton
 
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
@@ -29,12 +29,12 @@ Partial Public Class ToolboxForm
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(ToolboxForm))
-        Me.BtnMarquee = New SydaRa.Graphics.ToolBarButton
-        Me.BtnComment = New SydaRa.Graphics.ToolBarButton
-        Me.BtnPen = New SydaRa.Graphics.ToolBarButton
-        Me.BtnUndo = New SydaRa.Graphics.ToolBarButton
-        Me.BtnDelete = New SydaRa.Graphics.ToolBarButton
-        Me.BtnZoom = New SydaRa.Graphics.ToolBarButton
+        Me.BtnMarquee = New SydaRa.Forms.Controls.RolloverButton
+        Me.BtnComment = New SydaRa.Forms.Controls.RolloverButton
+        Me.BtnPen = New SydaRa.Forms.Controls.RolloverButton
+        Me.BtnUndo = New SydaRa.Forms.Controls.RolloverButton
+        Me.BtnDelete = New SydaRa.Forms.Controls.RolloverButton
+        Me.BtnZoom = New SydaRa.Forms.Controls.RolloverButton
         Me.SuspendLayout()
         '
         'BtnMarquee

@@ -22,7 +22,7 @@ Partial Public Class ToolboxForm
     End Sub
 
     Private Sub BtnComment_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnComment.Click
-        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Comments)
+        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.comment)
     End Sub
 
     Private Sub BtnPen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPen.Click

@@ -83,17 +83,17 @@ Public Class ListView
 
         Select Case ColumnType
             Case ColumnType.StringValue
-                Dim X As New SydaRa.Forms.Comparers.StringComparer
+                Dim X As New SydaRa.Comparers.StringComparer
                 X.SortOrder = SortOrder
                 X.SortColumn = ColumnIndex
                 Me.ListViewItemSorter = X
             Case ColumnType.DateValue
-                Dim X As New SydaRa.Forms.Comparers.DateComparer
+                Dim X As New SydaRa.Comparers.DateComparer
                 X.SortOrder = SortOrder
                 X.SortColumn = ColumnIndex
                 Me.ListViewItemSorter = X
             Case ColumnType.NumberValue
-                Dim X As New SydaRa.Forms.Comparers.NumberComparer
+                Dim X As New SydaRa.Comparers.NumberComparer
                 X.SortColumn = ColumnIndex
                 X.SortOrder = SortOrder
                 Me.ListViewItemSorter = X

@@ -37,6 +37,9 @@ Namespace com.sydarasoftware.www
         Public Sub New()
             MyBase.New
             Me.Url = "http://www.vendor.example/webservices/webservice.asmx"
+            ' The application's configuration may point the service elsewhere.
+            Dim ConfiguredUrl As String = System.Configuration.ConfigurationManager.AppSettings("FENSAREXWebService")
+            If Not String.IsNullOrEmpty(ConfiguredUrl) Then Me.Url = ConfiguredUrl
             ' Only a localhost URL on port 1024 or higher gets default credentials automatically.
             ' Any other starting URL is marked as explicitly set.
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
