@@ -124,7 +124,7 @@ Partial Class Canvas2
         '
         'PBCanvas
         '
-        Me.PBCanvas.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.PBCanvas.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left, System.Windows.Forms.AnchorStyles)
         Me.PBCanvas.BackColor = System.Drawing.Color.WhiteSmoke
         Me.PBCanvas.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.PBCanvas.ContextMenu = Me.CMToolbox

@@ -57,6 +57,8 @@ Partial Public Class Canvas2
     Public Sub New()
         MyBase.New()
         InitializeComponent()
+        ' The canvas is sized to the screen in pixels, so font scaling must not stretch it.
+        Me.AutoScale = False
         Me.SetStyle(ControlStyles.DoubleBuffer, True)
     End Sub
 
