@@ -31,6 +31,8 @@ Public Class ScreenGrabTests
     End Function
 
     Private Shared Sub Mouse(ByVal C As Canvas2, ByVal Kind As String, ByVal X As Integer, ByVal Y As Integer)
+        ' Lets the canvas paint first: the handles of a selected item are placed as it is drawn.
+        Application.DoEvents()
         Cursor.Position = C.PBCanvas.PointToScreen(New Point(X, Y))
         CallPrivate(C.PBCanvas, "On" & Kind, New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0))
     End Sub
@@ -159,6 +161,219 @@ Public Class ScreenGrabTests
         Assert.Contains("<font color=0000CC>disk ok<br></font>", Text)
         Assert.Contains("<font color=CC0000>disk full<br></font>", Text)
         Assert.Contains("<font color=000000>plain &lt;b&gt;<br></font>", Text)
+    End Sub
+
+    ' ---- The canvas (jobs 2, 4-11, 13)
+
+    <Fact>
+    Public Sub GrabScreenOpensACanvasWithTheScreenAndItsToolbox()
+        Dim Img As Image = SydaRa.Graphics.ScreenGrab2.CaptureScreen()
+        Assert.Equal(SystemInformation.VirtualScreen.Size, Img.Size)
+        Dim C As Canvas2 = Main.InitialiseCanvas(Img)
+        C.LoadCanvas(Img)
+        Assert.True(C.Visible)
+        Assert.Equal(SystemInformation.VirtualScreen.Size, C.PBCanvas.Size)
+        Assert.Equal(New Rectangle(Point.Empty, Img.Size), Background(C).GetBounds)
+        Assert.True(C.OwnedForms.Any(Function(F) TypeOf F Is ToolboxForm AndAlso F.Visible))
+        C.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CommentIsDrawnEditedStyledAndGivenArrows()
+        Dim C As Canvas2 = NewCanvas()
+        C.MIDraw.PerformClick()
+        Drag(C, 500, 400, 700, 480)
+        Dim D As DrawableComment = Assert.IsType(Of DrawableComment)(C.Pic.SelectedDrawable)
+        Assert.Equal(2, C.Pic.Drawables.Count)
+
+        Dim Prompt As New Timer With {.Interval = 200}
+        AddHandler Prompt.Tick,
+            Sub()
+                For Each F As Form In Application.OpenForms
+                    If TypeOf F Is TextPrompt Then
+                        Prompt.Stop()
+                        CType(F, TextPrompt).EnteredText = "Look here"
+                        CType(F, TextPrompt).BtnSave.PerformClick()
+                        Exit For
+                    End If
+                Next
+            End Sub
+        Prompt.Start()
+        Key(C, Keys.Enter)
+        Assert.Equal("Look here", D.Text)
+
+        C.MIAddArrow.PerformClick()
+        Assert.Equal(2, D.ArrowPaths.Count)
+        C.MIRemoveArrow.PerformClick()
+        Assert.Equal(1, D.ArrowPaths.Count)
+        C.MICommentTypeSpeechBubble.PerformClick()
+        Assert.Equal(DrawableComment.CommentTypes.SpeechBubble, D.CommentType)
+        Assert.Equal("SpeechBubble", Main.Settings.GetSetting(ScreenGrabSettings.Keys.DefaultCommentType))
+        C.MICommentTypeArrow.PerformClick()
+        C.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MarqueeCropsAndBlursTheScreenshot()
+        Dim C As Canvas2 = NewCanvas()
+        C.MIMarquee.PerformClick()
+        Drag(C, 540, 400, 740, 500)
+        C.MIBlurSelection.PerformClick()
+        Dim Img As Bitmap = CType(Background(C).Img, Bitmap)
+        Assert.Equal(New Size(400, 300), Img.Size)
+        ' Across the red and blue edge at x = 200 the colours now mix; outside the area they don't.
+        Dim Edge As Color = Img.GetPixel(199, 100)
+        Assert.True(Edge.R < 255 AndAlso Edge.B > 0)
+        Assert.Equal(Color.Red.ToArgb, Img.GetPixel(199, 10).ToArgb)
+        Assert.Equal(1, C.Pic.Drawables.Count)
+
+        Drag(C, 540, 400, 740, 500)
+        C.MICropSelection.PerformClick()
+        Assert.Equal(New Size(200, 100), Background(C).Img.Size)
+        Assert.Equal(New Point(540, 400), New Point(Background(C).X1, Background(C).Y1))
+        C.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PenDrawsAFreehandStroke()
+        Dim C As Canvas2 = NewCanvas()
+        C.MIPen.PerformClick()
+        Drag(C, 500, 400, 600, 450)
+        Dim P As DrawablePen = Assert.IsType(Of DrawablePen)(C.Pic.Drawables(1))
+        Assert.True(P.Points.Length > 1)
+        C.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MagnifierEnlargesTheScreenshotAtEachLevel()
+        Dim C As Canvas2 = NewCanvas()
+        C.MIZoom.PerformClick()
+        Drag(C, 600, 450, 660, 510)
+        Dim Z As DrawableZoom = Assert.IsType(Of DrawableZoom)(C.Pic.SelectedDrawable)
+        Assert.NotNull(Z.ImgToMagnify)
+        For Each Level As MenuItem In New MenuItem() {C.MiZoom200, C.MiZoom300, C.MiZoom500, C.MIZoom150}
+            Level.PerformClick()
+            Assert.Equal(CDbl(Level.Text.Replace("%", "")) / 100, Z.Scale)
+        Next
+        C.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ItemsAreSelectedMovedResizedLayeredDeletedAndUndone()
+        Dim C As Canvas2 = NewCanvas()
+        Try
+            C.MIMarquee.PerformClick()
+            Drag(C, 500, 400, 560, 440)
+            Drag(C, 600, 400, 660, 440)
+            Dim First As Drawable = CType(C.Pic.Drawables(1), Drawable)
+            Dim Second As Drawable = CType(C.Pic.Drawables(2), Drawable)
+
+            Drag(C, 530, 420, 540, 430)
+            Assert.Same(First, C.Pic.SelectedDrawable)
+            Assert.Equal(New Rectangle(510, 410, 60, 40), First.GetBounds)
+            Drag(C, 570, 450, 580, 460)
+            Assert.Equal(New Rectangle(510, 410, 70, 50), First.GetBounds)
+            Key(C, Keys.Left)
+            Key(C, Keys.Up)
+            Assert.Equal(New Point(509, 409), First.GetBounds.Location)
+
+            C.MIBringToFront.PerformClick()
+            Assert.Same(First, C.Pic.Drawables(2))
+            C.MISendToBack.PerformClick()
+            Assert.Same(First, C.Pic.Drawables(1))
+
+            C.Pic.SelectedDrawable = Second
+            Key(C, Keys.Delete)
+            Assert.Equal(2, C.Pic.Drawables.Count)
+            Key(C, Keys.Control Or Keys.Z)
+            Assert.Equal(3, C.Pic.Drawables.Count)
+
+            C.MIFullScreen.PerformClick()
+            Assert.Equal(C.FormBorderStyle = FormBorderStyle.None, SydaRa.Conversion.ToBoolean(Main.Settings.GetSetting(ScreenGrabSettings.Keys.DisplayFullWindow)))
+            C.MIViewToolbox.PerformClick()
+            Assert.False(C.OwnedForms.Any(Function(F) F.Visible))
+        Finally
+            C.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReloadPutsTheOriginalScreenshotBack()
+        Dim C As Canvas2 = NewCanvas()
+        C.MIMarquee.PerformClick()
+        Drag(C, 540, 400, 740, 500)
+        C.MICropSelection.PerformClick()
+        C.MIReloadScreenshot.PerformClick()
+        Assert.Equal(New Size(400, 300), Background(C).Img.Size)
+        C.Close()
+    End Sub
+
+    <Fact>
+    Public Sub FinishClosesTheCanvasAndKeepsItsDocument()
+        ClearSavedDocuments()
+        Dim C As Canvas2 = NewCanvas()
+        C.MIFinish.PerformClick()
+        Assert.True(C.IsDisposed)
+        Assert.Single(SavedDocuments)
+    End Sub
+
+    <Fact>
+    Public Sub SaveToFileWritesTheWatermarkedAreaInTheFormatOfItsExtension()
+        Dim C As Canvas2 = NewCanvas()
+        Dim Path As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".png")
+        CallPrivate(C, "SaveScreenshot", Path)
+        Assert.True(C.IsDisposed)
+        Using Saved As New Bitmap(Path)
+            Assert.Equal(Imaging.ImageFormat.Png.Guid, Saved.RawFormat.Guid)
+            Assert.Equal(New Size(402, 302), Saved.Size)
+            ' Unregistered: the watermark's box covers the top of the picture.
+            Assert.NotEqual(Color.Red.ToArgb, Saved.GetPixel(100, 10).ToArgb)
+            Assert.Equal(Color.Red.ToArgb, Saved.GetPixel(100, 290).ToArgb)
+        End Using
+        Assert.Equal(Path, CType(Clipboard.GetDataObject.GetData(DataFormats.FileDrop), String())(0))
+    End Sub
+
+    <Fact>
+    Public Sub EveryCloseKeepsADocumentAndAtMostTwelveStay()
+        ClearSavedDocuments()
+        For i As Integer = 1 To 12
+            Dim Old As String = IO.Path.Combine(Main.GetFileSaveDirectory, "old" & i & ".fensarex")
+            IO.File.WriteAllText(Old, "<screenshot />")
+            IO.File.SetLastWriteTime(Old, Date.Now.AddDays(-20 + i))
+        Next
+        Dim C As Canvas2 = NewCanvas()
+        Key(C, Keys.Control Or Keys.S)
+        Dim Files As IO.FileInfo() = SavedDocuments()
+        Assert.Equal(12, Files.Length)
+        Assert.DoesNotContain(Files, Function(F) F.Name = "old1.fensarex")
+        Dim Saved As String = C.Pic.FileName
+        Dim Doc As New Xml.XmlDocument
+        Doc.Load(Saved)
+        Assert.NotNull(Doc.SelectSingleNode("screenshot/DrawablePicture"))
+        Assert.NotNull(Doc.SelectSingleNode("screenshot/originalimage/DrawableImg"))
+        C.Close()
+        Assert.True(IO.File.Exists(Saved))
+        ClearSavedDocuments()
+    End Sub
+
+    <Fact>
+    Public Sub ChangedSettingsApplyToOpenCanvases()
+        Dim C As Canvas2 = NewCanvas()
+        Main.Settings.SetSetting(ScreenGrabSettings.Keys.BorderColor, Color.Green.ToArgb.ToString)
+        Main.Settings.SetSetting(ScreenGrabSettings.Keys.DisplayFullWindow, "True")
+        Main.Settings.SetSetting(ScreenGrabSettings.Keys.DefaultTool, CInt(DrawablePicture.PenStates.pen).ToString)
+        Try
+            Main.OnSettingsChanged()
+            Assert.Equal(Color.Green.ToArgb, Background(C).BorderPen.Pen.Color.ToArgb)
+            Assert.Equal(FormBorderStyle.None, C.FormBorderStyle)
+            Drag(C, 500, 400, 560, 440)
+            Assert.IsType(Of DrawablePen)(C.Pic.Drawables(1))
+        Finally
+            Main.Settings.SetSetting(ScreenGrabSettings.Keys.BorderColor, "")
+            Main.Settings.SetSetting(ScreenGrabSettings.Keys.DisplayFullWindow, "")
+            Main.Settings.SetSetting(ScreenGrabSettings.Keys.DefaultTool, "")
+            C.Close()
+        End Try
     End Sub
 
 End Class

@@ -11,14 +11,14 @@ Partial Class Canvas2
                 components.Dispose()
             End If
 
-            For Each m As MenuItem In CMSelectedItem.MenuItems
+            For Each m As MenuItem In New ArrayList(CMSelectedItem.MenuItems)
                 If Not m Is Nothing Then
                     m.Dispose()
                     m = Nothing
                 End If
             Next
 
-            For Each m As MenuItem In CMToolbox.MenuItems
+            For Each m As MenuItem In New ArrayList(CMToolbox.MenuItems)
                 If Not m Is Nothing Then
                     m.Dispose()
                     m = Nothing

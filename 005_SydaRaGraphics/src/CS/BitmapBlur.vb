@@ -23,25 +23,26 @@ Namespace CS
             R.Intersect(New Rectangle(0, 0, Bitmap.Width, Bitmap.Height))
             If R.Width = 0 OrElse R.Height = 0 Then Exit Sub
 
-            Dim Data As BitmapData = Bitmap.LockBits(R, ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb)
+            Dim Data As BitmapData = Bitmap.LockBits(New Rectangle(0, 0, Bitmap.Width, Bitmap.Height), ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb)
             Dim RowLength As Integer = Data.Stride \ 4
-            Dim Pixels(RowLength * R.Height - 1) As Integer
+            Dim Pixels(RowLength * Bitmap.Height - 1) As Integer
             Marshal.Copy(Data.Scan0, Pixels, 0, Pixels.Length)
             ' Rows first, then columns: the two passes make a square box average.
-            BlurLines(Pixels, R.Height, RowLength, R.Width, 1)
-            BlurLines(Pixels, R.Width, 1, R.Height, RowLength)
+            Dim Corner As Integer = R.Y * RowLength + R.X
+            BlurLines(Pixels, R.Height, Corner, RowLength, R.Width, 1)
+            BlurLines(Pixels, R.Width, Corner, 1, R.Height, RowLength)
             Marshal.Copy(Pixels, 0, Data.Scan0, Pixels.Length)
             Bitmap.UnlockBits(Data)
         End Sub
 
         ''' <summary>
-        ''' Replaces each pixel of LineCount lines, each Length pixels long, by the average of the
-        ''' pixels within Radius of it on its line.
+        ''' Replaces each pixel of LineCount lines, each Length pixels long from First on, by the
+        ''' average of the pixels within Radius of it on its line.
         ''' </summary>
-        Private Sub BlurLines(ByVal Pixels() As Integer, ByVal LineCount As Integer, ByVal LineStep As Integer, ByVal Length As Integer, ByVal PixelStep As Integer)
+        Private Sub BlurLines(ByVal Pixels() As Integer, ByVal LineCount As Integer, ByVal First As Integer, ByVal LineStep As Integer, ByVal Length As Integer, ByVal PixelStep As Integer)
             Dim Line(Length - 1) As Integer
             For L As Integer = 0 To LineCount - 1
-                Dim Start As Integer = L * LineStep
+                Dim Start As Integer = First + L * LineStep
                 For i As Integer = 0 To Length - 1
                     Line(i) = Pixels(Start + i * PixelStep)
                 Next
