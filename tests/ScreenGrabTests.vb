@@ -376,4 +376,45 @@ Public Class ScreenGrabTests
         End Try
     End Sub
 
+    ' ---- Load (job 12)
+
+    <Fact>
+    Public Sub LoadListsDocumentsNewestFirstAndReopensTheChosenOne()
+        ClearSavedDocuments()
+        Dim Older As Canvas2 = NewCanvas()
+        Older.MIPen.PerformClick()
+        Drag(Older, 500, 400, 600, 450)
+        Older.Close()
+        Threading.Thread.Sleep(1100)
+        NewCanvas().Close()
+
+        Dim Listed As String() = Nothing
+        Dim Driver As New Timer With {.Interval = 200}
+        AddHandler Driver.Tick,
+            Sub()
+                Dim F As LoadScreenshotForm = Application.OpenForms.OfType(Of LoadScreenshotForm).FirstOrDefault
+                If F Is Nothing Then Exit Sub
+                Driver.Stop()
+                Dim Items As FilePreview() = F.PnlFiles.Controls.Cast(Of FilePreview).ToArray
+                Listed = Items.Select(Function(I) I.FileName).ToArray
+                Assert.True(Items(0).IsSelected)
+                CallPrivate(Items(1), "OnClick", EventArgs.Empty)
+                Assert.True(Items(1).IsSelected AndAlso Not Items(0).IsSelected)
+                F.BtnOkay.PerformClick()
+            End Sub
+        Driver.Start()
+        Main.ShowFileList()
+
+        Dim Files As IO.FileInfo() = SavedDocuments.OrderByDescending(Function(F) F.LastWriteTime).ToArray
+        Assert.Equal(Files.Select(Function(F) F.FullName).ToArray, Listed)
+        Dim Reopened As Canvas2 = Application.OpenForms.OfType(Of Canvas2).Single
+        Try
+            Assert.IsType(Of DrawablePen)(Reopened.Pic.Drawables(1))
+            Assert.Equal(New Size(400, 300), Reopened.OriginalImage.Size)
+        Finally
+            Reopened.Close()
+            ClearSavedDocuments()
+        End Try
+    End Sub
+
 End Class
