@@ -7,7 +7,10 @@ Public Class SydaRaIOTests
     ''' Serves one request: the page at /page, 404 elsewhere.
     ''' </summary>
     Private Shared Function ServeOnce(ByVal Body As Byte()) As String
-        Dim Port As Integer = New Random().Next(20000, 40000)
+        Dim Free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Free.Start()
+        Dim Port As Integer = CType(Free.LocalEndpoint, Net.IPEndPoint).Port
+        Free.Stop()
         Dim Listener As New Net.HttpListener
         Listener.Prefixes.Add("http://127.0.0.1:" & Port & "/")
         Listener.Start()

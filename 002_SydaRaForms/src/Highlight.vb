@@ -54,6 +54,29 @@ Public Class Highlight
 
     End Sub
 
+    ''' <summary>
+    ''' Unless HideTips is set, shows one balloon with Text beside ParentControl on the side asked
+    ''' for. It stays beside the control as the control's form moves, and closes after ten ticks
+    ''' of its fade-out timer.
+    ''' </summary>
+    Public Shared Sub ShowTip(ByVal ParentControl As Control, ByVal Text As String, ByVal Align As HighlightAlign)
+        If HideTips Then Exit Sub
+        DisposeSharedComponents()
+        Dim Balloon As New Highlight
+        FrmHighlight = Balloon
+        Balloon.ParentControl = ParentControl
+        Balloon.Align = Align
+        Balloon.Text = Text
+        Balloon.SetPosition()
+        Balloon.CreateHighlightRegion()
+        Dim ParentForm As Form = ParentControl.FindForm
+        AddHandler ParentForm.Move, AddressOf Balloon.OnParentMoved
+        AddHandler Balloon.Disposed, Sub() RemoveHandler ParentForm.Move, AddressOf Balloon.OnParentMoved
+        Balloon.FadeOutTimer = New Timer With {.Interval = 1000}
+        Balloon.FadeOutTimer.Start()
+        Balloon.Show()
+    End Sub
+
     Public Shared Sub DisposeSharedComponents()
         If Not FrmHighlight Is Nothing Then
             FrmHighlight.Dispose()
