@@ -14,9 +14,8 @@ if [ -z "${DISPLAY:-}" ]; then
   export DISPLAY=:97
   sleep 1
 fi
-stubs/serve.sh start
-# The SMTP stand-in prints every message it receives; the mail tests read its output.
-/usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:25 > "$BIN"/smtp.log 2>&1 &
+# The site, the vendor service and SMTP stand-ins; the mail tests read what the SMTP one prints.
+SMTP_LOG="$PWD/$BIN/smtp.log" stubs/serve.sh start
 trap 'stubs/serve.sh stop; kill $(jobs -p) 2>/dev/null' EXIT
 set +e
 mono "$BIN"/xunit.console.exe "$BIN"/Tests.dll -parallel none -noshadow -appdomains denied "$@" | tee /tmp/sydara-tests.log
