@@ -214,7 +214,7 @@ Public Class ScreenGrabTests
     End Sub
 
     <Fact>
-    Public Sub MarqueeCropsAndBlursTheScreenshot()
+    Public Sub MarqueeCropsAndBlursTheScreenshotAndReloadUndoesThem()
         Dim C As Canvas2 = NewCanvas()
         C.MIMarquee.PerformClick()
         Drag(C, 540, 400, 740, 500)
@@ -231,6 +231,8 @@ Public Class ScreenGrabTests
         C.MICropSelection.PerformClick()
         Assert.Equal(New Size(200, 100), Background(C).Img.Size)
         Assert.Equal(New Point(540, 400), New Point(Background(C).X1, Background(C).Y1))
+        C.MIReloadScreenshot.PerformClick()
+        Assert.Equal(New Size(400, 300), Background(C).Img.Size)
         C.Close()
     End Sub
 
@@ -295,17 +297,6 @@ Public Class ScreenGrabTests
         Finally
             C.Close()
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub ReloadPutsTheOriginalScreenshotBack()
-        Dim C As Canvas2 = NewCanvas()
-        C.MIMarquee.PerformClick()
-        Drag(C, 540, 400, 740, 500)
-        C.MICropSelection.PerformClick()
-        C.MIReloadScreenshot.PerformClick()
-        Assert.Equal(New Size(400, 300), Background(C).Img.Size)
-        C.Close()
     End Sub
 
     <Fact>
