@@ -26,6 +26,29 @@ Public Class FormsTests
         Return Test()
     End Function
 
+    ''' <summary>
+    ''' Clicks the button, closing each message box that shows meanwhile so that none blocks the
+    ''' test, and gives their titles.
+    ''' </summary>
+    Private Shared Function MessageBoxesOnClick(ByVal F As Form, ByVal Name As String) As List(Of String)
+        Dim Shown As New List(Of String)
+        Dim Closer As New Timer With {.Interval = 100}
+        AddHandler Closer.Tick,
+            Sub()
+                For Each Open As Form In Application.OpenForms
+                    If Open.GetType.Name = "MessageBoxForm" Then
+                        Shown.Add(Open.Text)
+                        Open.Close()
+                        Exit For
+                    End If
+                Next
+            End Sub
+        Closer.Start()
+        CType(F.Controls.Find(Name, True)(0), Button).PerformClick()
+        Closer.Dispose()
+        Return Shown
+    End Function
+
     Private Shared Sub ClickColumn(ByVal LV As ListView, ByVal Column As Integer)
         GetType(System.Windows.Forms.ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(LV, New Object() {New ColumnClickEventArgs(Column)})
     End Sub
@@ -63,13 +86,13 @@ Public Class FormsTests
         IO.File.WriteAllText(Attachment, "attached")
         Dim Subject As String = "Test " & Guid.NewGuid.ToString
         Dim Reported As String = Nothing
-        Dim F As New SydaRa.Forms.SendEmailForm("me@example.test", "a@example.test;b@example.test", "127.0.0.1", Subject, "Hello", "Me", "old@example.test")
+        Dim F As New SydaRa.Forms.SendEmailForm("me@example.test", "ann@example.test;b@example.test; ", "127.0.0.1", Subject, "Hello", "Me", "gold@example.test;old@example.test;joann@example.test")
         AddHandler F.SettingsChanged, Sub(FromEmail, S, Signature, SMTP, Recipients) Reported = Recipients
         F.AddAttachment(Attachment)
         F.Show()
-        CType(F.Controls.Find("BtnOK", True)(0), Button).PerformClick()
+        Assert.Empty(MessageBoxesOnClick(F, "BtnOK"))
         Assert.True(F.Success)
-        Assert.Equal("b@example.test;a@example.test;old@example.test", Reported)
+        Assert.Equal("b@example.test;ann@example.test;gold@example.test;old@example.test;joann@example.test", Reported)
         Dim Log As String = IO.Path.Combine(Bin, "smtp.log")
         Assert.True(WaitFor(Function() IO.File.ReadAllText(Log).Split(New String() {"Subject: " & Subject}, StringSplitOptions.None).Length = 3))
         Assert.Contains("filename=""" & IO.Path.GetFileName(Attachment) & """", IO.File.ReadAllText(Log))
@@ -77,24 +100,9 @@ Public Class FormsTests
 
     <Fact>
     Public Sub SendEmailFormAsksForAMissingFromAndSendsNothing()
-        Dim Shown As String = Nothing
-        Dim Closer As New Timer With {.Interval = 100}
-        AddHandler Closer.Tick,
-            Sub()
-                For Each Open As Form In Application.OpenForms
-                    If Open.GetType.Name = "MessageBoxForm" Then
-                        Closer.Stop()
-                        Shown = Open.Text
-                        Open.Close()
-                        Exit For
-                    End If
-                Next
-            End Sub
         Dim F As New SydaRa.Forms.SendEmailForm("", "a@example.test", "127.0.0.1", "Nothing", "", "", "")
         F.Show()
-        Closer.Start()
-        CType(F.Controls.Find("BtnOK", True)(0), Button).PerformClick()
-        Assert.Equal("Please check your settings", Shown)
+        Assert.Equal({"Please check your settings"}, MessageBoxesOnClick(F, "BtnOK"))
         Assert.False(F.Success)
         Assert.True(F.Visible)
         F.Close()

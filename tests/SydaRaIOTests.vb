@@ -23,8 +23,9 @@ Public Class SydaRaIOTests
                 Else
                     C.Response.StatusCode = 404
                 End If
+                ' The listener is left open: stopping it at once makes Mono's listener send a second,
+                ' empty response that Mono's client sometimes reads as part of the body.
                 C.Response.Close()
-                Listener.Stop()
             End Sub)
         Return "http://127.0.0.1:" & Port & "/"
     End Function

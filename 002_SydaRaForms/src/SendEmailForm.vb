@@ -65,10 +65,10 @@ Partial Public Class SendEmailForm
         Dim str As String
         Dim s As String
 
-        ' Entries are not trimmed, and duplicates are dropped only when they match exactly. So "a;
-        ' a" gives "a" and " a".
+        ' Blank entries are dropped; the others are not trimmed, and duplicates are dropped only
+        ' when they match exactly. So "a; a" gives "a" and " a".
         For Each str In UnFilteredRecipient.Split(New Char() {";"c, ","c, ControlChars.Cr})
-            If str <> "" And (Not Checklist.Contains(str)) Then Checklist.Add(str)
+            If str.Trim <> "" And (Not Checklist.Contains(str)) Then Checklist.Add(str)
         Next
 
         sb = New Text.StringBuilder(ControlChars.NewLine, 100, True)
@@ -135,17 +135,17 @@ Partial Public Class SendEmailForm
         s = ""
         For Each str In DrpRecipient.Items
             str = Trim(str).ToLower
-            ' History entries are lowercased. An entry is skipped if it appears anywhere inside
-            ' the text kept so far, not only as a whole address.
-            If str <> "" AndAlso s.IndexOf(str) = -1 Then s &= ";" & str
+            ' History entries are lowercased. An entry is skipped if it is already kept as a
+            ' whole address.
+            If str <> "" AndAlso (s & ";").IndexOf(";" & str & ";") = -1 Then s &= ";" & str
         Next
 
         ' Place recently used addresses first
         For Each str In Checklist
-            ' Each address just sent is cut out of the history and put in front, so the last one
-            ' sent ends up first. For example, ";a;b" with b sent gives "b;;a;", and the steps
-            ' below turn that into "b;a".
-            s = str & ";" & (s.Replace(str, ""))
+            ' Each address just sent is taken out of the history as a whole entry and put in
+            ' front, so the last one sent ends up first. For example, ";a;b" with b sent gives
+            ' "b;;a;", and the steps below turn that into "b;a".
+            s = str & (";" & s & ";").Replace(";" & str & ";", ";")
         Next
 
         Dim s2 As String
@@ -176,7 +176,7 @@ Partial Public Class SendEmailForm
         If Me.Text = "" Then Me.Text = "Untitled Message"
     End Sub
 
-    Private Sub SendEmailForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DrpRecipient.KeyDown, MyBase.KeyDown
+    Private Sub SendEmailForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If e.Alt And e.KeyCode = Keys.S Then
             BtnSend_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Escape Then
