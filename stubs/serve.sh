@@ -28,6 +28,8 @@ events {}
 http {
   access_log $RUN/access.log; client_body_temp_path $RUN/body; fastcgi_temp_path $RUN/fastcgi;
   proxy_temp_path $RUN/proxy; uwsgi_temp_path $RUN/uwsgi; scgi_temp_path $RUN/scgi;
+  # A full error log (past 1,000,000 bytes, more once encoded) is uploaded in one request.
+  client_max_body_size 16m;
   $(site 8080 9000 "$ROOT/examples/SydaRaWeb")
   $(site 8081 9001 "$ROOT/stubs/VendorService")
 }

@@ -44,8 +44,19 @@ Public Class ScreenGrabTests
         Mouse(C, "MouseUp", X2, Y2)
     End Sub
 
+    ''' <summary>
+    ''' A key as the focused control gets it from the display, through the form's key handling. A
+    ''' key with Control goes to the form directly: the display's modifier state can't be set here.
+    ''' </summary>
     Private Shared Sub Key(ByVal C As Canvas2, ByVal K As Keys)
-        CallPrivate(C, "OnKeyDown", New KeyEventArgs(K))
+        If (K And Keys.Modifiers) <> Keys.None Then
+            CallPrivate(C, "OnKeyDown", New KeyEventArgs(K))
+            Exit Sub
+        End If
+        Dim Msg As Message = Message.Create(C.ActiveControl.Handle, &H100, New IntPtr(K), IntPtr.Zero)
+        If C.ActiveControl.PreProcessControlMessage(Msg) <> PreProcessControlState.MessageProcessed Then
+            CallPrivate(C.ActiveControl, "WndProc", Msg)
+        End If
     End Sub
 
     Private Shared Function Background(ByVal C As Canvas2) As DrawableImg
@@ -123,17 +134,22 @@ Public Class ScreenGrabTests
         Dim Path As String = IO.Path.GetTempFileName
         IO.File.Delete(Path)
         Dim Marker As String = "marker " & Guid.NewGuid.ToString
-        Dim L As New HTMLTraceListener(Path, 400)
+        ' Main's limit, so that the form shows and uploads a log as full as the program's.
+        Dim L As New HTMLTraceListener(Path, 1000000)
         Dim Full As Integer = 0
         AddHandler L.LogFull, Sub() Full += 1
         L.WriteLine("error> " & Marker)
         Assert.Equal(0, Full)
-        L.WriteLine(New String("x"c, 300))
-        Assert.Equal(1, Full)
+        Do
+            L.WriteLine("a line of the log " & New String("x"c, 100))
+        Loop Until Full = 1
+        Assert.True(L.GetTraceBytes > 1000000)
 
+        Dim Opening As Stopwatch = Stopwatch.StartNew
         Dim F As New UploadTraceForm(L, True, False)
         F.Show()
-        Assert.Contains(Marker, F.TxtTrace.Text)
+        Assert.InRange(Opening.ElapsedMilliseconds, 0, 10000)
+        Assert.Contains(F.LstTrace.Items.Cast(Of String), Function(Line) Line.EndsWith("<font color=CC0000>" & Marker))
         F.BtnUpload.PerformClick()
         Assert.Equal("The error log has been uploaded. Thank you.", F.LblMessage.Text)
         Assert.Contains(Marker, IO.File.ReadAllText(IO.Path.Combine(Bin, "../../../stubs/VendorService/App_Data/traces.txt")))
@@ -289,11 +305,19 @@ Public Class ScreenGrabTests
             Assert.Equal(2, C.Pic.Drawables.Count)
             Key(C, Keys.Control Or Keys.Z)
             Assert.Equal(3, C.Pic.Drawables.Count)
+            Key(C, Keys.Escape)
+            Key(C, Keys.Delete)
+            Assert.Equal(3, C.Pic.Drawables.Count)
 
             C.MIFullScreen.PerformClick()
             Assert.Equal(C.FormBorderStyle = FormBorderStyle.None, SydaRa.Conversion.ToBoolean(Main.Settings.GetSetting(ScreenGrabSettings.Keys.DisplayFullWindow)))
             C.MIViewToolbox.PerformClick()
             Assert.False(C.OwnedForms.Any(Function(F) F.Visible))
+            ' The next canvas keeps the toolbox hidden; showing it again is kept too.
+            Dim NextCanvas As Canvas2 = NewCanvas()
+            Assert.False(NextCanvas.OwnedForms.Any(Function(F) F.Visible))
+            NextCanvas.MIViewToolbox.PerformClick()
+            NextCanvas.Close()
         Finally
             C.Close()
         End Try

@@ -59,8 +59,18 @@ Partial Public Class Canvas2
         InitializeComponent()
         ' The canvas is sized to the screen in pixels, so font scaling must not stretch it.
         Me.AutoScale = False
+        ' The edit notice holds the focus, so the form previews the keys for PBCanvas_KeyDown.
+        Me.KeyPreview = True
         Me.SetStyle(ControlStyles.DoubleBuffer, True)
     End Sub
+
+    ''' <summary>
+    ''' The arrow keys move the selected drawable in PBCanvas_KeyDown rather than the focus.
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+        If keyData >= Keys.Left AndAlso keyData <= Keys.Down Then Return False
+        Return MyBase.ProcessDialogKey(keyData)
+    End Function
 
     Private Sub Canvas_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     End Sub
@@ -752,7 +762,7 @@ Partial Public Class Canvas2
                 Case Keys.Escape
                     Me.Pic.SelectedDrawable = Nothing
                 Case Keys.Delete
-                    Me.Pic.Remove(Me.Pic.SelectedDrawable)
+                    MIDelete_Click(Nothing, Nothing)
                 Case Keys.Enter
                     RunAction()
                     'Arrows
@@ -1335,8 +1345,10 @@ Partial Public Class Canvas2
         If Me.FrmToolbox Is Nothing Then Exit Sub
         If Me.FrmToolbox.Visible Then
             Me.FrmToolbox.Hide()
+            Main.Settings.SetSetting(ScreenGrabSettings.Keys.ShowToolbox, False.ToString)
         Else
             Me.FrmToolbox.Show()
+            Main.Settings.SetSetting(ScreenGrabSettings.Keys.ShowToolbox, True.ToString)
         End If
     End Sub
 

@@ -121,6 +121,9 @@ Public Class SystemTrayForm
     ''' closing this form always ends the application.
     ''' </summary>
     Private Sub SystemTrayForm_Closed(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        ' The tray icon goes first; left to Mono's finalizer, it can keep the process at full CPU.
+        SystemTrayIcon.Visible = False
+        SystemTrayIcon.Dispose()
         Me.Dispose()
     End Sub
 

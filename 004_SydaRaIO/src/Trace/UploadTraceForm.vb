@@ -8,7 +8,11 @@ Namespace Trace
         Inherits System.Windows.Forms.Form
 
         Public NeverNotifyErrorLog As Boolean
-        Public TxtTrace As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Location = New Point(8, 40), .Size = New Size(484, 300), .Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right}
+        ''' <summary>
+        ''' The log, a line an item. Mono takes minutes to lay out a megabyte of text in a multiline
+        ''' TextBox, and a ListBox shows it at once.
+        ''' </summary>
+        Public LstTrace As New ListBox With {.HorizontalScrollbar = True, .IntegralHeight = False, .Location = New Point(8, 40), .Size = New Size(484, 300), .Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right}
         Public LblMessage As New Label With {.Location = New Point(8, 8), .Size = New Size(484, 30)}
         Public WithEvents ChkNeverNotify As New CheckBox With {.Text = "Never notify me when the error log is full", .Location = New Point(8, 348), .Width = 300, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Left}
         Public WithEvents BtnUpload As New Button With {.Text = "Upload", .Location = New Point(336, 346), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
@@ -22,7 +26,7 @@ Namespace Trace
             Me.NeverNotifyErrorLog = NeverNotifyErrorLog
             Me.Text = "Error log"
             Me.ClientSize = New Size(500, 380)
-            Me.Controls.AddRange(New Control() {LblMessage, TxtTrace, ChkNeverNotify, BtnUpload, BtnClose})
+            Me.Controls.AddRange(New Control() {LblMessage, LstTrace, ChkNeverNotify, BtnUpload, BtnClose})
             Me.CancelButton = BtnClose
             If LogIsFull Then
                 LblMessage.Text = "The error log is full. Please upload it so that the errors can be looked into."
@@ -30,7 +34,8 @@ Namespace Trace
                 LblMessage.Text = "The error log so far:"
             End If
             ChkNeverNotify.Checked = NeverNotifyErrorLog
-            TxtTrace.Text = Listener.GetCurrentTrace()
+            ' The log is HTML, its lines ending in <br>.
+            LstTrace.Items.AddRange(Listener.GetCurrentTrace().Split(New String() {"<br>", vbNewLine}, StringSplitOptions.None))
         End Sub
 
         Private Sub ChkNeverNotify_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ChkNeverNotify.CheckedChanged
@@ -46,7 +51,7 @@ Namespace Trace
                 Dim Service As New SydaRa.Web.com.sydarasoftware.www.FENSAREXWebService
                 Service.UploadTrace(Listener.GetCurrentTrace())
                 Listener.ClearLog()
-                TxtTrace.Text = ""
+                LstTrace.Items.Clear()
                 LblMessage.Text = "The error log has been uploaded. Thank you."
                 BtnUpload.Enabled = False
             Catch ex As Exception
