@@ -1345,11 +1345,10 @@ Partial Public Class Canvas2
         If Me.FrmToolbox Is Nothing Then Exit Sub
         If Me.FrmToolbox.Visible Then
             Me.FrmToolbox.Hide()
-            Main.Settings.SetSetting(ScreenGrabSettings.Keys.ShowToolbox, False.ToString)
         Else
             Me.FrmToolbox.Show()
-            Main.Settings.SetSetting(ScreenGrabSettings.Keys.ShowToolbox, True.ToString)
         End If
+        Main.Settings.SetSetting(ScreenGrabSettings.Keys.ShowToolbox, Me.FrmToolbox.Visible.ToString)
     End Sub
 
     Private Sub VScrollBar1_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles VScrollBar1.Scroll
