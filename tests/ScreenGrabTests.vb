@@ -138,7 +138,8 @@ Public Class ScreenGrabTests
         Dim L As New HTMLTraceListener(Path, 1000000)
         Dim Full As Integer = 0
         AddHandler L.LogFull, Sub() Full += 1
-        L.WriteLine("error> " & Marker)
+        ' Under Mono an exception's text breaks its lines with a bare line feed, which the listener leaves as it is.
+        L.WriteLine("error> first line" & vbLf & Marker)
         Assert.Equal(0, Full)
         Do
             L.WriteLine("a line of the log " & New String("x"c, 100))
@@ -149,7 +150,7 @@ Public Class ScreenGrabTests
         Dim F As New UploadTraceForm(L, True, False)
         F.Show()
         Assert.InRange(Opening.ElapsedMilliseconds, 0, 10000)
-        Assert.Contains(F.LstTrace.Items.Cast(Of String), Function(Line) Line.EndsWith("<font color=CC0000>" & Marker))
+        Assert.Contains(Marker, F.LstTrace.Items.Cast(Of String))
         F.BtnUpload.PerformClick()
         Assert.Equal("The error log has been uploaded. Thank you.", F.LblMessage.Text)
         Assert.Contains(Marker, IO.File.ReadAllText(IO.Path.Combine(Bin, "../../../stubs/VendorService/App_Data/traces.txt")))

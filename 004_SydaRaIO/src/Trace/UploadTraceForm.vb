@@ -34,8 +34,8 @@ Namespace Trace
                 LblMessage.Text = "The error log so far:"
             End If
             ChkNeverNotify.Checked = NeverNotifyErrorLog
-            ' The log is HTML, its lines ending in <br>.
-            LstTrace.Items.AddRange(Listener.GetCurrentTrace().Split(New String() {"<br>", vbNewLine}, StringSplitOptions.None))
+            ' The log is HTML, its lines ending in <br>, or in a line break that was written without one, such as Mono's bare line feed.
+            LstTrace.Items.AddRange(Listener.GetCurrentTrace().Split(New String() {"<br>", vbNewLine, vbLf}, StringSplitOptions.None))
         End Sub
 
         Private Sub ChkNeverNotify_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ChkNeverNotify.CheckedChanged
