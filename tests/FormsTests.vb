@@ -90,7 +90,16 @@ Public Class FormsTests
         AddHandler F.SettingsChanged, Sub(FromEmail, S, Signature, SMTP, Recipients) Reported = Recipients
         F.AddAttachment(Attachment)
         F.Show()
+        ' Alt+S pressed while the first message is going out adds no second send.
+        Dim Progress As New List(Of String)
+        Dim Status As Control = F.Controls.Find("LblMessage", True)(0)
+        AddHandler Status.TextChanged,
+            Sub()
+                Progress.Add(Status.Text)
+                If Progress.Count = 1 Then F.GetType.GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, New Object() {New KeyEventArgs(System.Windows.Forms.Keys.Alt Or System.Windows.Forms.Keys.S)})
+            End Sub
         Assert.Empty(MessageBoxesOnClick(F, "BtnOK"))
+        Assert.Equal({"Sending to ann@example.test (1/2)", "Sending to b@example.test (2/2)", "Message sent"}, Progress)
         Assert.True(F.Success)
         Assert.Equal("b@example.test;ann@example.test;gold@example.test;old@example.test;joann@example.test", Reported)
         Dim Log As String = IO.Path.Combine(Bin, "smtp.log")
@@ -195,12 +204,14 @@ Public Class FormsTests
         A.AddAction("open", "&Open")
         A.SetExtensionCommandLine("open", "ScreenGrab.exe ""%1""")
         A.SetDefaultAction("open")
+        A.SetDefaultIcon("ScreenGrab.exe,0")
         Dim Root As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot
         Try
             Assert.Equal(Type, Root.OpenSubKey(".sydaratest").GetValue(""))
             Assert.Equal("SydaRa test file", Root.OpenSubKey(Type).GetValue(""))
             Assert.Equal("open", Root.OpenSubKey(Type & "\Shell").GetValue(""))
             Assert.Equal("ScreenGrab.exe ""%1""", Root.OpenSubKey(Type & "\Shell\open\Command").GetValue(""))
+            Assert.Equal("ScreenGrab.exe,0", Root.OpenSubKey(Type & "\DefaultIcon").GetValue(""))
         Finally
             Root.DeleteSubKeyTree(Type)
             Root.DeleteSubKeyTree(".sydaratest")

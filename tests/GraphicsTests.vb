@@ -27,6 +27,8 @@ Public Class GraphicsTests
         Pic.Remove(CType(Pic.Drawables(1), Drawable))
         Assert.Equal(New Integer() {1, 2}, Pic.Drawables.Cast(Of DrawableLabel).Select(Function(L) L.LabelNumber).ToArray)
         Assert.Equal(2, Pic.MaximumLabelNumber)
+        ' A new label is a Medium circle centred on the point it is given.
+        Assert.Equal(New Rectangle(28, -2, 24, 24), New DrawableLabel(40, 10, 40, 10, Color.Red.ToArgb).GetBounds)
     End Sub
 
     <Fact>
@@ -60,6 +62,8 @@ Public Class GraphicsTests
         Assert.Equal(CStr(Color.Red.ToArgb), CType(Back.Drawables(3), DrawablePen).BorderPen.ColorARG)
         Assert.Equal(3.0, CType(Back.Drawables(4), DrawableZoom).Scale)
         Assert.Equal(4, CType(Back.Drawables(5), DrawableLabel).LabelNumber)
+        ' A font wrapper left at its defaults gives a 10 point Arial.
+        Assert.Equal(10.0F, New SydaRa.Graphics.Serializable.SerializableFont().GetFont.SizeInPoints)
     End Sub
 
     <Fact>
@@ -75,6 +79,13 @@ Public Class GraphicsTests
         Assert.Equal(Imaging.ImageFormat.Png, SydaRa.Graphics.Library.GetImageFormat(".PNG"))
         Assert.Equal(Imaging.ImageFormat.Jpeg, SydaRa.Graphics.Library.GetImageFormat("jpeg"))
         Assert.Throws(Of Exception)(Function() SydaRa.Graphics.Library.GetImageFormat("txt"))
+
+        ' Distance to a segment is measured to the nearest point on it.
+        Assert.Equal(5.0, SydaRa.Graphics.Library.DistToSegment(5, 5, 0, 0, 10, 0))
+        ' Greyscale keeps white white.
+        Dim White As New Bitmap(1, 1)
+        White.SetPixel(0, 0, Color.White)
+        Assert.Equal(Color.White.ToArgb, CType(SydaRa.Graphics.Library.CreateGrayScale(White), Bitmap).GetPixel(0, 0).ToArgb)
     End Sub
 
 End Class

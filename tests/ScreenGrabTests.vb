@@ -178,6 +178,12 @@ Public Class ScreenGrabTests
         Assert.Contains("<font color=0000CC>disk ok<br></font>", Text)
         Assert.Contains("<font color=CC0000>disk full<br></font>", Text)
         Assert.Contains("<font color=000000>plain &lt;b&gt;<br></font>", Text)
+
+        ' A listener of one type gathers only that type's messages.
+        Dim Errors As New TraceTypeListener("error")
+        Errors.WriteLine("info> disk ok")
+        Errors.WriteLine("error> disk full")
+        Assert.Equal("disk full" & vbNewLine, Errors.GetCurrentTrace)
     End Sub
 
     ' ---- The canvas (jobs 2, 4-11, 13)
@@ -260,6 +266,9 @@ Public Class ScreenGrabTests
         Drag(C, 500, 400, 600, 450)
         Dim P As DrawablePen = Assert.IsType(Of DrawablePen)(C.Pic.Drawables(1))
         Assert.True(P.Points.Length > 1)
+        ' A stroke drawn up and to the left is bounded from its last point to its first.
+        Drag(C, 700, 500, 640, 470)
+        Assert.Equal(New Rectangle(640, 470, 60, 30), CType(C.Pic.Drawables(2), DrawablePen).GetBounds)
         C.Close()
     End Sub
 
@@ -336,6 +345,23 @@ Public Class ScreenGrabTests
     <Fact>
     Public Sub SaveToFileWritesTheWatermarkedAreaInTheFormatOfItsExtension()
         Dim C As Canvas2 = NewCanvas()
+        ' A folder that does not exist: the reason is shown, and the canvas stays open.
+        Dim Shown As String = Nothing
+        Dim Closer As New Timer With {.Interval = 100}
+        AddHandler Closer.Tick,
+            Sub()
+                Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(F) F.GetType.Name = "MessageBoxForm")
+                If Box Is Nothing Then Exit Sub
+                Closer.Stop()
+                ' Mono's message box keeps its text in this field.
+                Shown = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
+                Box.Close()
+            End Sub
+        Closer.Start()
+        CallPrivate(C, "SaveScreenshot", IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString, "shot.png"))
+        Closer.Dispose()
+        Assert.False(C.IsDisposed)
+        Assert.StartsWith("Your image could not be saved: ", Shown)
         Dim Path As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".png")
         CallPrivate(C, "SaveScreenshot", Path)
         Assert.True(C.IsDisposed)

@@ -52,6 +52,14 @@ Public Class WebTests
         Assert.True(Text.IndexOf(">First<") < Text.IndexOf(">Second<"))
         Assert.True(Text.IndexOf(">Second<") < Text.IndexOf("img/bottomright.gif"))
         Assert.Equal(4, Text.Split(New String() {"<tr>"}, StringSplitOptions.None).Length - 1)
+
+        ' Without BGColor the table renders with no back colour.
+        Dim Plain As New BorderTable With {.ImgRoot = "img/"}
+        CallProtected(Plain, "EnsureChildControls")
+        CallProtected(Plain, "OnPreRender", EventArgs.Empty)
+        Html = New IO.StringWriter
+        Plain.RenderControl(New System.Web.UI.HtmlTextWriter(Html))
+        Assert.DoesNotContain("background-color", Html.ToString)
     End Sub
 
     <Fact>
@@ -108,6 +116,11 @@ Public Class WebTests
         Assert.Equal("Signed in: ann@example.test", GetPage(Site & "Login.aspx?email=ann@example.test&keys=editors", Cookies))
         Assert.Equal("User: ann@example.test<br>Editors: True<br>Authors: False<br>SuperAdmin: False", GetPage(Site & "User.aspx", Cookies))
         GetPage(Site & "Logout.aspx", Cookies)
+        Assert.Equal("Nobody is signed in", GetPage(Site & "User.aspx", Cookies))
+
+        ' A corrupted cookie, one that no longer decrypts, signs nobody in.
+        Cookies = New Net.CookieContainer
+        Cookies.Add(New Net.Cookie("SydaRaAuth", "QUJDREVGMDEyMzQ1Njc4OQ==", "/", "127.0.0.1"))
         Assert.Equal("Nobody is signed in", GetPage(Site & "User.aspx", Cookies))
     End Sub
 

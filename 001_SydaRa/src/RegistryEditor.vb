@@ -27,7 +27,7 @@ Public Class RegistryEditor
         Dim obj As RegistryKey
         Try
             obj = Registry.LocalMachine.OpenSubKey(Me.KeyPath)
-            If obj Is Nothing Then Registry.LocalMachine.CreateSubKey(Me.KeyPath)
+            If obj Is Nothing Then obj = Registry.LocalMachine.CreateSubKey(Me.KeyPath)
         Catch ex As Exception
             Throw New Exception("Error creating registry hierarchy. Please ensure you " & _
             "are running this application with full administrator priviliges. " & ex.ToString)

@@ -14,6 +14,11 @@ Partial Class Highlight
                 If Not TextAreaBrush Is Nothing Then
                     TextAreaBrush.Dispose()
                 End If
+                If Not HighlightPath Is Nothing Then HighlightPath.Dispose()
+                If Not TextAreaPath Is Nothing Then TextAreaPath.Dispose()
+                If Not BorderPen Is Nothing Then BorderPen.Dispose()
+                If Not TextBrush Is Nothing Then TextBrush.Dispose()
+                If Not Me.Region Is Nothing Then Me.Region.Dispose()
             Catch ex As Exception
 
             End Try

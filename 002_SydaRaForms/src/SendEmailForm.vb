@@ -142,6 +142,7 @@ Partial Public Class SendEmailForm
 
         ' Place recently used addresses first
         For Each str In Checklist
+            str = Trim(str).ToLower
             ' Each address just sent is taken out of the history as a whole entry and put in
             ' front, so the last one sent ends up first. For example, ";a;b" with b sent gives
             ' "b;;a;", and the steps below turn that into "b;a".
@@ -177,7 +178,8 @@ Partial Public Class SendEmailForm
     End Sub
 
     Private Sub SendEmailForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
-        If e.Alt And e.KeyCode = Keys.S Then
+        ' While a send runs, BtnOK is disabled and Alt+S waits for it like a click would.
+        If e.Alt And e.KeyCode = Keys.S AndAlso BtnOK.Enabled Then
             BtnSend_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Escape Then
             Me.Success = False

@@ -47,17 +47,20 @@ Public Class SystemWorking
         End Set
     End Property
 
+    ' Numbers each loop that StartWorking queues; a loop whose number is no longer current ends.
+    Private LoopNumber As Integer = 0
     Public Sub StartWorking()
         If _IsRunning = True Then Return
         Count = 0
         _IsRunning = True
-        ThreadPool.QueueUserWorkItem(AddressOf OnPaintThread, Nothing)
+        LoopNumber += 1
+        ThreadPool.QueueUserWorkItem(AddressOf OnPaintThread, LoopNumber)
     End Sub
     Public Sub StopWorking()
         _IsRunning = False
     End Sub
     Private Sub OnPaintThread(ByVal Obj As Object)
-        While Not Me.IsDisposed And _IsRunning = True
+        While Not Me.IsDisposed And _IsRunning = True And Obj = LoopNumber
             Try
                 ' Invoke runs IncrementCount on the UI thread and blocks until it finishes. If it
                 ' throws, for example before the handle exists, the loop waits a second and
@@ -68,8 +71,9 @@ Public Class SystemWorking
                 Thread.Sleep(1000)
             End Try
         End While
-        ' Clearing the flag when the loop ends lets StartWorking queue a new loop.
-        _IsRunning = False
+        ' Clearing the flag when the loop ends lets StartWorking queue a new loop. A loop replaced
+        ' by a newer one leaves the flag to it.
+        If Obj = LoopNumber Then _IsRunning = False
     End Sub
     Public Sub IncrementCount()
         ' Count wraps once it passes Width / BallWidth. With Width 383 and BallWidth 8 that is

@@ -144,9 +144,10 @@ Partial Public Class Canvas2
         Me.PBCanvas.Left = 0
         Me.PBCanvas.Top = 0
 
+        ' The toolbox sits 10 right of and 50 below the canvas's top-left, in screen coordinates.
         Dim Pt As New Point(Me.Left, Me.Top)
-        Me.FrmToolbox.Left = Me.FrmToolbox.PointToScreen(Pt).X + 10
-        Me.FrmToolbox.Top = Me.FrmToolbox.PointToScreen(Pt).Y + 50
+        Me.FrmToolbox.Left = Pt.X + 10
+        Me.FrmToolbox.Top = Pt.Y + 50
 
         ' SaveState and RevertState need this; before it runs they only trace an exception.
         Me.Undo = New UndoRedo
@@ -629,7 +630,9 @@ Partial Public Class Canvas2
             GPath.Transform(Matrix)
 
             'Crop out only the ellipsed area
+            Dim Whole As Bitmap = bmp
             bmp = SydaRa.Graphics.Library.Crop(bmp, GPath)
+            If Not bmp Is Whole Then Whole.Dispose()
             Dim OriginalW, OriginalH As Integer
             Dim NewWidth, NewHeight As Double
             OriginalW = bmp.Width
@@ -641,7 +644,9 @@ Partial Public Class Canvas2
 
 
             'Enlarge cropped image
+            Dim Cropped As Bitmap = bmp
             bmp = DirectCast(bmp.GetThumbnailImage(CInt(NewWidth), CInt(NewHeight), Nothing, Nothing), Bitmap)
+            Cropped.Dispose()
             bmp.MakeTransparent(Color.Empty)
 
             'Crop into enlarged image so we can paste it back onto the original screenshot
@@ -652,7 +657,9 @@ Partial Public Class Canvas2
             Matrix.Translate(-GPath.GetBounds.X, -GPath.GetBounds.Y)
             Matrix.Translate(CSng((NewWidth - OriginalW) / 2), CSng((NewHeight - OriginalH) / 2))
             GPath.Transform(Matrix)
+            Dim Enlarged As Bitmap = bmp
             bmp = SydaRa.Graphics.Library.Crop(bmp, GPath)
+            If Not bmp Is Enlarged Then Enlarged.Dispose()
 
             Zoom.ImgToMagnify = bmp
 
@@ -1074,7 +1081,7 @@ Partial Public Class Canvas2
 
     ''' <summary>
     ''' An empty FileName means copy to the clipboard; any other value writes the file. The form
-    ''' closes at the end either way.
+    ''' closes at the end, unless its file could not be written.
     ''' </summary>
     Private Sub SaveScreenshot(Optional ByVal FileName As String = "")
         Dim Splash As SplashScreen = Nothing
@@ -1170,21 +1177,24 @@ Partial Public Class Canvas2
                     ' Passing True keeps the data on the clipboard after the application exits.
                     Clipboard.SetDataObject(d2, True)
 
-                Catch ex As Exception
+                Catch ex As Exception When FileName = ""
                     MsgBox("The image could not be saved to the clipboard. Please try again")
                 End Try
 
             Catch ex As Exception
+                ' A file that could not be written, for example in a missing folder, is reported
+                ' with its reason, and the canvas stays open so that it can be saved elsewhere.
                 Trace.WriteLine(ex.ToString)
                 MsgBox("Your image could not be saved: " & ex.Message, MsgBoxStyle.OKOnly, Main.ApplicationTitle)
+                If FileName <> "" Then Return
             End Try
         Finally
             If Not Splash Is Nothing Then
                 Splash.Dispose()
             End If
         End Try
-        ' This runs whether or not saving succeeded. Closing also writes the .fensarex file through
-        ' Canvas_Closing.
+        ' This runs after a copy or a save, and after a failed copy. Closing also writes the
+        ' .fensarex file through Canvas_Closing.
         Me.Close()
     End Sub
 

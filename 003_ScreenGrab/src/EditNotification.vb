@@ -37,7 +37,11 @@ Partial Public Class EditNotification
 
     Private Sub OnPaintThread(ByVal Obj As Object)
         Do Until Me.IsDisposed
-            Invoke(Marshall)
+            Try
+                Invoke(Marshall)
+            Catch ex As Exception
+                ' The control was disposed after the check above; the loop ends at the next one.
+            End Try
 
             System.Threading.Thread.Sleep(50)
         Loop
@@ -61,7 +65,7 @@ Partial Public Class EditNotification
             pevent.Graphics.DrawRectangle(BorderPen, Me.ClientRectangle)
 
             Dim txt As String = "editing image...right click screen for options"
-            pevent.Graphics.DrawString(txt, Me.Font, New SolidBrush(Color.Black), 5, 10)
+            pevent.Graphics.DrawString(txt, Me.Font, Brushes.Black, 5, 10)
         Catch ex As Exception
         End Try
     End Sub

@@ -39,6 +39,8 @@ Partial Public Class LoadScreenshotForm
             For Each FI As System.IO.FileInfo In di.GetFiles("*.fensarex")
                 Files.Add(FI)
             Next
+            ' The previews of an earlier binding are disposed, which also takes them off the panel.
+            Do While PnlFiles.Controls.Count > 0 : PnlFiles.Controls(0).Dispose() : Loop
 
             If Files.Count = 0 Then
                 BtnOkay.Enabled = False
@@ -84,10 +86,12 @@ Partial Public Class LoadScreenshotForm
                     OnSelectItem(CType(PnlFiles.Controls(0), FilePreview))
                 Else
                     SelectedItem = Nothing
+                    BtnOkay.Enabled = False
                 End If
             End If
 
         Catch ex As Exception
+            Trace.WriteLine("Could not list the saved screenshots: " & ex.ToString)
             System.Windows.Forms.Cursor.Current = Cursors.Default
         End Try
 

@@ -53,8 +53,10 @@ Module Main
             End If
 
         Catch ex As Exception
-            ' A failed start only shows this message; the tray form is still run below.
+            ' A failed start shows this message. The tray form, if it was made, is still run
+            ' below; without it there is nothing to run, and the program ends.
             MsgBox("Initialisation has encountered an error: " & ex.Message & ". This situation may be resolved by checking your settings file", , ApplicationTitle)
+            If FrmSystemTray Is Nothing Then Exit Sub
         End Try
 
         'flush the memory

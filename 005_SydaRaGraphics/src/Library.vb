@@ -83,7 +83,8 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
             Return Math.Sqrt(dx * dx + dy * dy)
         End If
 
-        Dim t As Double = (px + py - x1 - y1) / (dx + dy)
+        ' The projection of the point onto the segment's line, as a fraction of the segment.
+        Dim t As Double = ((px - x1) * dx + (py - y1) * dy) / (dx * dx + dy * dy)
         ' If t is below 0, measure to the first endpoint; if above 1, to the second; otherwise to
         ' the point a fraction t along the segment.
         If t < 0 Then
@@ -131,7 +132,9 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
         Dim path As New GraphicsPath(FillMode.Alternate)
         path.AddPolygon(pgon_pts)
         Dim rgn As New Drawing.Region(path)
-        Return rgn.IsVisible(x, y)
+        PointNearPolygon = rgn.IsVisible(x, y)
+        rgn.Dispose()
+        path.Dispose()
     End Function
 #End Region
 
@@ -240,7 +243,9 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
             Dim B As Bitmap = CType(rBase.Clone, Bitmap)
 
             G.DrawImage(B, New PointF(X, Y))
+            B.Dispose()
         Next
+        rBase.Dispose()
         G.Dispose()
         Return Img
     End Function
@@ -274,8 +279,11 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
             G.DrawImage(Img, -Br.Left, -Br.Top)
 
             G.Dispose()
+            RRegion.Dispose()
             Return Result
-        Catch
+        Catch ex As Exception
+            ' Callers get Nothing; the reason goes to the trace.
+            Trace.WriteLine("Could not crop: " & ex.ToString)
         End Try
     End Function
     ''' <summary> Convert the string extension into a .NET imageformat, throw an error if it is invalid
@@ -320,9 +328,8 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
                 C = Bmp.GetPixel(X, Y)
                 Alpha = C.A
 
-                ' The weights sum to 0.9, so white gives 229.5. CInt rounds half to even, so white
-                ' becomes 230, not 255.
-                GrayScale = CInt((C.R * 0.3) + (C.G * 0.3) + (C.B * 0.3))
+                ' Luminance weights 0.3, 0.59 and 0.11 sum to 1, so white stays 255.
+                GrayScale = CInt((C.R * 0.3) + (C.G * 0.59) + (C.B * 0.11))
 
                 Bmp.SetPixel(X, Y, Color.FromArgb(Alpha, GrayScale, GrayScale, GrayScale))
             Next

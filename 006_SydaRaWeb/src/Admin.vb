@@ -35,9 +35,9 @@ Public Class Admin
         If ASPSessionVar.GetSessionCookie(Context, MainPageStr, SessionID) = True Then
             ASPX.Headers.Add("Cookie: " & MainPageStr & "=" & SessionID)
         End If
-        Dim WebResp As Net.WebResponse = ASPX.GetResponse()
-        Dim SR As New IO.StreamReader(WebResp.GetResponseStream)
-        Return SR.ReadToEnd()
+        Using WebResp As Net.WebResponse = ASPX.GetResponse(), SR As New IO.StreamReader(WebResp.GetResponseStream)
+            Return SR.ReadToEnd()
+        End Using
     End Function
 
     Public Shared Sub LogError(ByVal Msg As String, Optional ByVal Path As String = "")
@@ -59,7 +59,7 @@ Public Class Admin
         Dim JS As String
         ' Backslashes are doubled first so the escapes added after them stay single. The text ends
         ' up inside a single-quoted script string.
-        JS = "<script language=javascript>alert('" & S.Replace("\", "\\").Replace("'", "\'").Replace("/", "//").Replace(vbCrLf, "\n") & "');"
+        JS = "<script language=javascript>alert('" & S.Replace("\", "\\").Replace("'", "\'").Replace("/", "\/").Replace(vbCrLf, "\n") & "');"
 
         If Redirect <> "" Then
             ' This runs only after the alert is dismissed, since alert blocks the script.

@@ -15,12 +15,12 @@ Public Class WebFormsUser
     Public Overloads Function IsInGroup(ByVal Key As System.Enum, Optional ByVal KeySplit As String = ";") As Boolean
 
         ' superadmin passes every check. admin passes every check except superadmin.
-        If IsInGroup("superadmin", ";") Then Return True
+        If IsInGroup("superadmin", KeySplit) Then Return True
 
         If Not Key.ToString.ToLower = "superadmin" And _
-            IsInGroup("admin", ";") Then Return True
+            IsInGroup("admin", KeySplit) Then Return True
 
-        Return IsInGroup(Key.ToString, ";")
+        Return IsInGroup(Key.ToString, KeySplit)
     End Function
 
     Private Overloads Function IsInGroup(ByVal Key As String, Optional ByVal KeySplit As String = ";") As Boolean
@@ -77,8 +77,8 @@ Public Class WebFormsUser
             Throw New Exception("Could not load cookie (" & CookieName & "): " & ex.ToString)
         End Try
 
-        ' With no cookie, an empty cookie or empty UserData, the result is Nothing rather than
-        ' an exception.
+        ' With no cookie, an empty cookie, a cookie that cannot be decrypted, an expired ticket
+        ' or empty UserData, the result is Nothing rather than an exception.
         If AuthCookie Is Nothing Then Return Nothing
         If AuthCookie.Value = "" Then Return Nothing
 
@@ -88,7 +88,7 @@ Public Class WebFormsUser
         If Not AuthCookie Is Nothing Then
             If AuthCookie.Value <> "" Then
                 authTicket = System.Web.Security.FormsAuthentication.Decrypt(AuthCookie.Value)
-                If authTicket.UserData <> "" Then
+                If authTicket IsNot Nothing AndAlso Not authTicket.Expired AndAlso authTicket.UserData <> "" Then
 
                     Response = Deserialize(authTicket.UserData, ExpectedType)
                     Return Response

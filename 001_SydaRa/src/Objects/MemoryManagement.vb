@@ -7,13 +7,13 @@ Public Class MemoryManagement
         System.GC.Collect()
         System.GC.WaitForPendingFinalizers()
         If System.Environment.OSVersion.Platform = System.PlatformID.Win32NT Then
-            SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess.Handle, -1, -1)
+            SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess.Handle, New IntPtr(-1), New IntPtr(-1))
         End If
     End Sub
 
     Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal process As IntPtr, _
-           ByVal minimumWorkingSetSize As Integer, _
-           ByVal maximumWorkingSetSize As Integer) As Integer
+           ByVal minimumWorkingSetSize As IntPtr, _
+           ByVal maximumWorkingSetSize As IntPtr) As Integer
 
 End Class
 End Namespace

@@ -87,12 +87,16 @@ Namespace Objects
 
     End Function
     ''' <summary>
-    ''' Returns Nothing when the text is not valid Base64 or the bytes are not an image.
+    ''' Returns Nothing when the text is not valid Base64 or the bytes are not an image. The
+    ''' bitmap is a copy that no longer needs the stream, which is closed here.
     ''' </summary>
     Public Shared Function StringToBitmap(ByVal sImageData As String) As Bitmap
       Try
         Dim ms As MemoryStream = New MemoryStream(System.Convert.FromBase64String(sImageData))
-        Dim bImage As Bitmap = CType(Bitmap.FromStream(CType(ms, Stream)), Bitmap)
+        Dim bImage As Bitmap
+        Using Decoded As Image = Bitmap.FromStream(CType(ms, Stream))
+          bImage = New Bitmap(Decoded)
+        End Using
         ms.Close()
         Return bImage
       Catch

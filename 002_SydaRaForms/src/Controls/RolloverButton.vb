@@ -83,9 +83,8 @@ Public Class RolloverButton
             For X = 0 To Bmp.Width - 1
                 Dim ThisColor As Color = Bmp.GetPixel(X, Y)
                 A = ThisColor.A
-                ' Each channel weighs 0.3, so white (255,255,255) gives CInt(229.5) = 230 and
-                ' greys come out slightly darker.
-                Gray = CInt(ThisColor.R * 0.3 + ThisColor.G * 0.3 + ThisColor.B * 0.3)
+                ' Luminance weights 0.3, 0.59 and 0.11 sum to 1, so white stays 255.
+                Gray = CInt(ThisColor.R * 0.3 + ThisColor.G * 0.59 + ThisColor.B * 0.11)
                 Bmp.SetPixel(X, Y, Color.FromArgb(A, Gray, Gray, Gray))
             Next
         Next
@@ -128,6 +127,7 @@ Public Class RolloverButton
                 SF.Alignment = StringAlignment.Center
 
                 pevent.Graphics.DrawString(Me.Text, Me.Font, TextBrush, TextRect, SF)
+                SF.Dispose()
             End If
         Catch
         End Try
@@ -135,11 +135,15 @@ Public Class RolloverButton
 
     Private Sub RolloverButton_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         Try
-            ' Gradient bounds are fixed at creation, so both brushes are rebuilt on every resize.
-            ' An empty client area makes the constructor throw, and the earlier brushes stay in
-            ' place.
-            BGBrush = New LinearGradientBrush(Me.ClientRectangle, Color.White, Color.Gainsboro, LinearGradientMode.ForwardDiagonal)
-            BGBrushOver = New LinearGradientBrush(Me.ClientRectangle, Color.White, Color.WhiteSmoke, LinearGradientMode.ForwardDiagonal)
+            ' Gradient bounds are fixed at creation, so both brushes are rebuilt on every resize,
+            ' the current one follows, and the old ones are disposed. An empty client area makes
+            ' the constructor throw, and the earlier brushes stay in place.
+            Dim NewBrush As New LinearGradientBrush(Me.ClientRectangle, Color.White, Color.Gainsboro, LinearGradientMode.ForwardDiagonal)
+            Dim NewBrushOver As New LinearGradientBrush(Me.ClientRectangle, Color.White, Color.WhiteSmoke, LinearGradientMode.ForwardDiagonal)
+            If CurrentBrush Is BGBrushOver Then CurrentBrush = NewBrushOver Else If CurrentBrush Is BGBrush Then CurrentBrush = NewBrush
+            If Not BGBrush Is Nothing Then BGBrush.Dispose() : BGBrushOver.Dispose()
+            BGBrush = NewBrush
+            BGBrushOver = NewBrushOver
         Catch
         End Try
     End Sub

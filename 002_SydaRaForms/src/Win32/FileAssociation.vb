@@ -43,8 +43,9 @@ Public Class FileAssociation
     End Sub
     Public Sub SetDefaultIcon(ByVal Icon As String)
         Dim k = Registry.ClassesRoot
-        Dim Shellk As RegistryKey = k.OpenSubKey(FileType, True)
-        Shellk.SetValue("DefaultIcon", Icon)
+        ' The icon is the default value of the type's DefaultIcon subkey.
+        Dim Shellk As RegistryKey = k.OpenSubKey(FileType, True).CreateSubKey("DefaultIcon")
+        Shellk.SetValue("", Icon)
     End Sub
 End Class
 End Namespace

@@ -317,7 +317,12 @@ Namespace Trace
         End Sub
 
         Public Overrides Function GetCurrentTrace() As String
-            Return Me.Errors.ToString()
+            ' The stored messages in the order they came, each with the newline WriteLine gave it.
+            Dim Trace As New System.Text.StringBuilder
+            For Each I As ErrorLogItem In Me.Errors
+                Trace.Append(I.Message)
+            Next
+            Return Trace.ToString()
         End Function
 
 

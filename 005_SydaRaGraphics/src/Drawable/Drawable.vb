@@ -236,6 +236,7 @@ Public MustInherit Class Drawable
         ' EditButtonIsAt and HighlightEditIcon only see its last drawn position.
         If ShowEditButton Then
             'Edit Button
+            If Not EditIcon Is Nothing Then EditIcon.Dispose()
             EditIcon = New GraphicsPath(FillMode.Alternate)
             ReDim P(2)
             P(0) = New Point(R.X + R.Width - 22, R.Y + 2)
@@ -325,6 +326,7 @@ Public MustInherit Class Drawable
             If Not Font Is Nothing Then Font.Dispose()
             If Not HandleBrush Is Nothing Then HandleBrush.Dispose()
             If Not HandlePen Is Nothing Then HandlePen.Dispose()
+            If Not EditIcon Is Nothing Then EditIcon.Dispose()
 
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.ToString)

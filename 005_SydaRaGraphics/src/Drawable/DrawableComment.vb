@@ -103,6 +103,7 @@ Namespace Drawable
             ' never less than 10.
             Dim TextAreaRadius As Integer = CInt(Math.Min(ht / 2.0, wid / 2.0))
             TextAreaRadius = Math.Max(TextAreaRadius, 10)
+            If TextAreaPath IsNot Nothing Then TextAreaPath.Dispose()
             TextAreaPath = New GraphicsPath()
             TextAreaPath.AddArc(xmin, ymin, TextAreaRadius, TextAreaRadius, 180, 90)
             TextAreaPath.AddArc(xmax - TextAreaRadius, ymin, TextAreaRadius, TextAreaRadius, 270, 90)
@@ -125,6 +126,7 @@ Namespace Drawable
             mt.Translate(xmin + wid \ 2, ymin + ht \ 2 - arrow \ 2)
             Dim ArrowCenter As New Point(X1 + ((X2 - X1) \ 2), Y1 + ((Y2 - Y1) \ 2)) 'center of arrow
             For Each AP As ArrowPath In ArrowPaths
+                If AP.GraphicsPath IsNot Nothing Then AP.GraphicsPath.Dispose()
                 AP.GraphicsPath = New GraphicsPath()
                 Dim ArrowXDiff As Integer = AP.ArrowPoint.X - ArrowCenter.X
                 Dim ArrowYDiff As Integer = AP.ArrowPoint.Y - ArrowCenter.Y
@@ -139,6 +141,7 @@ Namespace Drawable
                 AP.GraphicsPath.CloseFigure()
                 AP.GraphicsPath.Transform(mt)
             Next
+            mt.Dispose()
             ' Draw widens the outline with this width. The box style uses 3.
             BorderPen.Width = 5
 
@@ -153,6 +156,7 @@ Namespace Drawable
             Dim TextAreaRadius As Integer = 15
             Dim ht As Integer = Math.Abs(ymin - ymax)
             Dim wid As Integer = Math.Abs(xmin - xmax)
+            If TextAreaPath IsNot Nothing Then TextAreaPath.Dispose()
             TextAreaPath = New GraphicsPath()
             TextAreaPath.AddArc(xmin, ymin, TextAreaRadius, TextAreaRadius, 180, 90)
             TextAreaPath.AddArc(xmax - TextAreaRadius, ymin, TextAreaRadius, TextAreaRadius, 270, 90)
@@ -180,6 +184,7 @@ Namespace Drawable
                 ' The shaft stops arrowwidth short, so the 30 px head ends on ArrowPoint once it
                 ' is rotated.
                 LenTillArrow -= arrowwidth
+                If AP.GraphicsPath IsNot Nothing Then AP.GraphicsPath.Dispose()
                 AP.GraphicsPath = New GraphicsPath()
                 ' The consecutive AddLine calls are joined into one figure: a shaft 20 px thick
                 ' (arrow - 2 * depth), a head 60 px tall and 30 px long, then back along the
@@ -191,6 +196,7 @@ Namespace Drawable
                 AP.GraphicsPath.CloseFigure()
                 AP.GraphicsPath.Transform(mt)
             Next
+            mt.Dispose()
             FillBrush = New SolidBrush(Color.FromArgb(230, 230, 230, 230))
             BorderPen.Width = 3
         End Sub
@@ -214,6 +220,7 @@ Namespace Drawable
                     End If
                     Dim TextBrush As New SolidBrush(Color.Black)
                     gr.DrawString(Text, Me.Font, TextBrush, TextRectangle)
+                    TextBrush.Dispose()
                     If IsSelected Then
                         Highlight(gr)
                         If CurrentArrowPath IsNot Nothing Then gr.DrawPath(HighLightPen, CurrentArrowPath.GraphicsPath)
@@ -245,6 +252,7 @@ Namespace Drawable
                     FullPath.Widen(BorderPen.Pen)
 
                     Dim FullPathRegion As New Region(FullPath)
+                    If _BorderBrush IsNot Nothing Then _BorderBrush.Dispose()
                     BorderBrush = New SolidBrush(Color.FromArgb(CInt(BorderPen.ColorARG)))
                     gr.FillRegion(BorderBrush, FullPathRegion)
                     Dim PresetBrush As System.Drawing.Drawing2D.PathGradientBrush = Nothing
@@ -255,6 +263,7 @@ Namespace Drawable
                                 PresetBrush.CenterColor = Color.White
                                 PresetBrush.SurroundColors = New Color() {Color.LightSteelBlue}
                                 gr.FillPath(PresetBrush, AP.GraphicsPath)
+                                PresetBrush.Dispose()
                             End If
                         Next
 
@@ -272,8 +281,11 @@ Namespace Drawable
                     End Try
 
                     FullPath.Dispose()
+                    FullPathRegion.Dispose()
+                    PolyRegion.Dispose()
                     Dim TextBrush As New SolidBrush(Color.Black)
                     gr.DrawString(Text, Font, TextBrush, TextRectangle)
+                    TextBrush.Dispose()
                     If IsSelected Then
                         Highlight(gr)
                         If CurrentArrowPath IsNot Nothing Then gr.DrawPath(HighLightPen, CurrentArrowPath.GraphicsPath)

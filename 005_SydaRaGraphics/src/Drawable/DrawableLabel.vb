@@ -26,7 +26,8 @@ Namespace Drawable
             Return _Width
         End Get
         Set(ByVal Value As LabelSize)
-            If value = _Width Then Exit Property
+            ' An unchanged size is applied once, while the label still has the default font.
+            If value = _Width AndAlso Not _Font Is Nothing Then Exit Property
             ' Half the change in diameter is applied to each side, so the centre stays put. Medium
             ' to Large gives (34-24)/2 = 5, so the box grows 5 on every side. Every size pair
             ' differs by 10 or 20, so the halving is exact.
@@ -66,8 +67,8 @@ Namespace Drawable
         Me.New()
         Me.X1 = X1 - Me.Width / 2
         Me.Y1 = Y1 - Me.Width / 2
-        Me.X2 = X1 + Me.Width
-        Me.Y2 = Y1 + Me.Width
+        Me.X2 = Me.X1 + Me.Width
+        Me.Y2 = Me.Y1 + Me.Width
         Me.Width = Me.Width
         Me.BorderPen.ColorARG = ColorRGB
     End Sub

@@ -66,8 +66,11 @@ Namespace Drawable
                 Dim gp As Drawing2D.GraphicsPath = New Drawing2D.GraphicsPath(Drawing2D.FillMode.Alternate)
                 gp.AddRectangle(Me.GetBounds)
                 gp.CloseAllFigures()
-                ' Cropped to the union of drawable bounds before scaling.
+                ' Cropped to the union of drawable bounds before scaling; the uncropped bitmap is
+                ' disposed.
+                Dim Whole As Bitmap = bit
                 bit = Library.Crop(bit, gp)
+                If Not bit Is Whole Then Whole.Dispose()
 
                 gp.Dispose()
 
@@ -194,6 +197,8 @@ Namespace Drawable
         End Sub
 
         Public Function GetBounds() As Rectangle
+            ' A picture with no drawables covers nothing.
+            If Drawables.Count = 0 Then Return Rectangle.Empty
             Dim minx As Integer = 10000
             Dim maxx As Integer = 0
             Dim miny As Integer = 10000

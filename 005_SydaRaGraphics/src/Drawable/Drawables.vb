@@ -15,6 +15,7 @@ Namespace Drawable
         Public Overrides Sub Dispose()
             MyBase.Dispose()
             If Not _Img Is Nothing Then _Img.Dispose()
+            If Not GlassBrush Is Nothing Then GlassBrush.Dispose()
         End Sub
 
         Private _Img As Image
@@ -211,6 +212,7 @@ Namespace Drawable
                     gr.DrawImage(ImgToMagnify, New PointF(b.Left, b.Top))
                 End If
 
+                If Not Me.GlassBrush Is Nothing Then Me.GlassBrush.Dispose()
                 Me.GlassBrush = New System.Drawing.Drawing2D.PathGradientBrush(EllipsePath)
                 Me.GlassBrush.CenterColor = Color.FromArgb(50, 255, 255, 255)
                 Me.GlassBrush.SurroundColors = New Color() {Color.FromArgb(50, 100, 100, 100)}
@@ -330,6 +332,9 @@ Namespace Drawable
             Me.New()
             Me.X1 = X1
             Me.Y1 = Y1
+            ' The box starts at the first point, so ScaleToPoint grows it from there.
+            Me.X2 = X1
+            Me.Y2 = Y1
             ' A stroke grows point by point through ScaleToPoint rather than by corner scaling.
             IsScalable = False
             Points(0) = New PointF(X1, Y1)
@@ -370,6 +375,8 @@ Namespace Drawable
                 NewPoints(i) = new_pt
             Next
             Points = NewPoints
+            ' The box moves with the points.
+            MyBase.Translate(DeltaX, DeltaY)
         End Sub
 
         Public Overrides Function TrySelect(ByVal x As Integer, ByVal y As Integer) As SydaRa.Graphics.Drawable.DrawablePicture.DrawableState
@@ -378,10 +385,9 @@ Namespace Drawable
                 Dim found As Boolean = False
                 Dim p As PointF
                 For Each p In Points
-                    ' The root of the Manhattan distance: under 5 means |dx|+|dy| below 25, so dx
-                    ' 10, dy 10 gives √20 ≈ 4.47, a hit. Only the vertices are tested, not the
-                    ' curve between them.
-                    If Math.Sqrt(Math.Abs(p.X - x) + Math.Abs(p.Y - y)) < 5 Then
+                    ' A hit is within 5 pixels of a vertex, so dx 3, dy 3 is one and dx 10, dy 10
+                    ' is not. Only the vertices are tested, not the curve between them.
+                    If Math.Sqrt((p.X - x) ^ 2 + (p.Y - y) ^ 2) < 5 Then
                         found = True
                         CurrentState = DrawablePicture.DrawableState.dragging
                         Exit For
@@ -400,7 +406,7 @@ Namespace Drawable
                 Dim p As PointF
                 For Each p In Points
                     ' See if we're over the point.
-                    If Math.Sqrt(Math.Abs(p.X - x) + Math.Abs(p.Y - y)) < 5 Then
+                    If Math.Sqrt((p.X - x) ^ 2 + (p.Y - y) ^ 2) < 5 Then
                         Return DrawablePicture.DrawableState.dragging
                     End If
                 Next p

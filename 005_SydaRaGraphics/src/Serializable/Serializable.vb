@@ -53,7 +53,7 @@ Public Class SerializableFont
     Public FamilyName As String = "Arial"
     Public EmSize As Single = 10.0F
     Public Style As FontStyle = FontStyle.Regular
-    Public Unit As Int32 = 10
+    Public Unit As Int32 = GraphicsUnit.Point
 
     Public Sub New()
     End Sub

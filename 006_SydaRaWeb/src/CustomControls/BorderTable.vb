@@ -70,6 +70,7 @@ Namespace CustomControls
 
         <System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")> _
         Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
+            MyBase.OnPreRender(e)
             ' A non-empty ImgRoot overrides all eight individual image settings. It is prefixed
             ' directly, so it must end with a path separator, e.g. "img/" gives "img/left.gif".
             If ImgRoot <> "" Then
@@ -168,7 +169,10 @@ Namespace CustomControls
 
             _Table.CellPadding = 0
             _Table.CellSpacing = 0
-            _Table.BackColor = System.Drawing.Color.FromName(BGColor)
+            ' Without BGColor the table has no back colour.
+            If Not BGColor = "" Then
+                _Table.BackColor = System.Drawing.Color.FromName(BGColor)
+            End If
             If Not CssClass = "" Then
                 _Table.CssClass = CssClass
             End If

@@ -7,7 +7,8 @@ Imports System.Web.UI.WebControls
 Namespace CustomControls
     ''' <summary>
     ''' An image that never renders wider than Width. A larger source is swapped for a cached
-    ''' thumbnail, and a smaller one narrows Width to its natural size.
+    ''' thumbnail, and a smaller one narrows Width to its natural size. Without a Width the
+    ''' image renders as it is.
     ''' </summary>
     <ParseChildren(False)> Public Class Image
         Inherits System.Web.UI.WebControls.Image
@@ -27,7 +28,7 @@ Namespace CustomControls
             Dim image As System.Drawing.Image = System.Drawing.Image.FromFile(path)
             Dim imgWidth As Double = image.Width
 
-            If imgWidth > Width.Value Then
+            If Not Width.IsEmpty AndAlso imgWidth > Width.Value Then
                 writer.Write("<!-- " & Width.Value & "px thumbnail required for " & image.Width & "px image -->")
 
                 path = System.Web.HttpContext.Current.Server.MapPath(ImageUrl)
@@ -50,6 +51,7 @@ Namespace CustomControls
                     Catch exio As Exception
                         writer.Write("<!-- Thumbnail failed '" & exio.Message & "' -->")
                     End Try
+                    thumbnail.Dispose()
                 Else
                     Me.ImageUrl = Me.ImageUrl.Replace(ext, newname)
                 End If
@@ -59,6 +61,8 @@ Namespace CustomControls
                 ' Narrowing Width to the natural size means the image is never stretched.
                 Me.Width = New Unit(image.Width, UnitType.Pixel)
             End If
+            ' The file is released before the img tag is written.
+            image.Dispose()
             MyBase.Render(writer)
         End Sub
     End Class

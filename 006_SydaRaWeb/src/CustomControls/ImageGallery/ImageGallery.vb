@@ -265,12 +265,16 @@ Namespace CustomControls.ImageGallery
             graphic.DrawString(Me.Heading, font, solidBrush, size, stringformat)
 
             If Not SubHeading = "" Then
+                font.Dispose()
+                solidBrush.Dispose()
                 font = New System.Drawing.Font("Arial", 12, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Pixel)
                 solidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
                 size = New System.Drawing.RectangleF(3, (Me.PreviewImgWidth / 4) + 20, bitmap.Width - 6, 50)
                 graphic.DrawString(SubHeading, font, solidBrush, size, stringformat)
             End If
 
+            font.Dispose()
+            solidBrush.Dispose()
             font = New System.Drawing.Font("Arial", 8)
             solidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             size = New System.Drawing.RectangleF(3, Me.PreviewImgWidth / 2, bitmap.Width - 6, Me.PreviewImgWidth / 4)
@@ -303,7 +307,7 @@ Namespace CustomControls.ImageGallery
             bsbjs.Append("for (var i=0; i<s.length; i++) {")
             bsbjs.Append("var id = s[i].id;")
             bsbjs.Append("if (id.indexOf('_imggallerygroup') != -1){")
-            bsbjs.Append("if (id.indexOf('_imggallerygroup' + groupnumber) != -1){")
+            bsbjs.Append("if (id.substring(id.lastIndexOf('_imggallerygroup')) == '_imggallerygroup' + groupnumber){")
             bsbjs.Append("document.getElementById(id).style.display=""" & """;")
             bsbjs.Append("} else {")
             bsbjs.Append("document.getElementById(id).style.display=""none"";")
@@ -371,7 +375,7 @@ Namespace CustomControls.ImageGallery
 
                 TD2.Text = gg.Name
                 TD2.Attributes.Add("onclick", "ShowThumbnails('" & gg.GroupNumber & "')")
-                TD2.Attributes.Add("cursor", "hand")
+                TD2.Style.Add("cursor", "pointer")
 
                 tr2.Cells.Add(TD2)
                 menutable.Rows.Add(tr2)

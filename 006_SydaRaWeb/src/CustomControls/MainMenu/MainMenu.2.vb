@@ -67,8 +67,8 @@ Public Class MainMenu
 
             lNavigateToHtml += MI.NavigateURL.Replace("~/", "")
         Else
-            ' Absolute targets are emitted in lower case because lNavigateTo was lowercased.
-            lNavigateToHtml = lNavigateTo
+            ' Absolute targets are emitted as given; only the test above ignores case.
+            lNavigateToHtml = MI.NavigateURL
         End If
 
         TD.Text = MI.Text
@@ -108,6 +108,7 @@ Public Class MainMenu
 
     <System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")> _
     Protected Overrides Sub OnPreRender(ByVal e As System.EventArgs)
+        MyBase.OnPreRender(e)
         ' access the webform controls and modify their extra properties here.
         Dim lRow As New TableRow
         Dim iMenuItem As Integer
