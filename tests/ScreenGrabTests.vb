@@ -373,6 +373,24 @@ Public Class ScreenGrabTests
             Assert.Equal(Color.Red.ToArgb, Saved.GetPixel(100, 290).ToArgb)
         End Using
         Assert.Equal(Path, CType(Clipboard.GetDataObject.GetData(DataFormats.FileDrop), String())(0))
+        ' Through the menu's dialog: the name is typed and Open clicked, and the canvas closes too.
+        C = NewCanvas()
+        Path = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".bmp")
+        Dim Picker As New Timer With {.Interval = 100}
+        AddHandler Picker.Tick,
+            Sub()
+                Dim Dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(F) F.Text = "Save screenshot...")
+                If Dialog Is Nothing Then Exit Sub
+                Picker.Stop()
+                Dialog.Controls.OfType(Of ComboBox).First(Function(B) B.Text = "Screenshot").Text = Path
+                CType(Dialog.AcceptButton, Button).PerformClick()
+            End Sub
+        Picker.Start()
+        C.MISaveToFile.PerformClick()
+        Picker.Dispose()
+        Application.DoEvents()
+        Assert.True(IO.File.Exists(Path))
+        Assert.True(C.IsDisposed)
     End Sub
 
     <Fact>

@@ -1052,8 +1052,8 @@ Partial Public Class Canvas2
             d.FileName = "Screenshot"
             d.Multiselect = False
             d.Title = "Save screenshot..."
-            ' Saving happens in FileOk while the dialog is still open. Cancelling the dialog saves
-            ' nothing and leaves the form open.
+            ' FileOk starts the save, which runs after the dialog closes. Cancelling the dialog
+            ' saves nothing and leaves the form open.
             AddHandler d.FileOk, AddressOf Me.OnFileSelected
 
             d.ShowDialog(Me)
@@ -1076,7 +1076,8 @@ Partial Public Class Canvas2
             Exit Sub
         End If
 
-        SaveScreenshot(FileName)
+        ' The save runs once the dialog has closed: a form under a modal dialog can't be closed.
+        Me.BeginInvoke(New Action(Of String)(AddressOf SaveScreenshot), FileName)
     End Sub
 
     ''' <summary>

@@ -16,36 +16,44 @@ Public Class FileAssociation
         ' The extension's default value points to the FileType key.
         Dim Ext As RegistryKey = k.CreateSubKey(Extension)
         Ext.SetValue("", FileType)
+        Ext.Close()
     End Sub
     Public Sub SetDescription(ByVal Description As String)
         Dim k = Registry.ClassesRoot
         Dim Old As RegistryKey = k.CreateSubKey(FileType)
         Old.SetValue("", Description)
+        Old.Close()
     End Sub
     Public Sub AddAction(ByVal Verb As String, ByVal ActionDescription As String)
         Dim k = Registry.ClassesRoot
         ' The FileType key must already exist, so call SetDescription first. Otherwise OpenSubKey
         ' returns Nothing and this throws.
-        Dim Old As RegistryKey = k.OpenSubKey(FileType, True).CreateSubKey("Shell").CreateSubKey(Verb)
+        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType, True), Shell As RegistryKey = TypeKey.CreateSubKey("Shell")
+        Dim Old As RegistryKey = Shell.CreateSubKey(Verb)
         Old.SetValue("", ActionDescription)
+        Old.Close() : Shell.Close() : TypeKey.Close()
     End Sub
     Public Sub SetExtensionCommandLine(ByVal Command As String, ByVal CommandLine As String, Optional ByVal Name As String = "")
         Dim k = Registry.ClassesRoot
         ' The verb must be added with AddAction first. An empty Name writes the default value.
-        Dim Comm As RegistryKey = k.OpenSubKey(FileType).OpenSubKey("Shell").OpenSubKey(Command, True).CreateSubKey("Command")
+        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType), Shell As RegistryKey = TypeKey.OpenSubKey("Shell")
+        Dim Verb As RegistryKey = Shell.OpenSubKey(Command, True), Comm As RegistryKey = Verb.CreateSubKey("Command")
         Comm.SetValue(Name, CommandLine)
+        Comm.Close() : Verb.Close() : Shell.Close() : TypeKey.Close()
 
     End Sub
     Public Sub SetDefaultAction(ByVal Verb As String)
         Dim k = Registry.ClassesRoot
-        Dim Shell As RegistryKey = k.OpenSubKey(FileType).OpenSubKey("Shell", True)
+        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType), Shell As RegistryKey = TypeKey.OpenSubKey("Shell", True)
         Shell.SetValue("", Verb)
+        Shell.Close() : TypeKey.Close()
     End Sub
     Public Sub SetDefaultIcon(ByVal Icon As String)
         Dim k = Registry.ClassesRoot
         ' The icon is the default value of the type's DefaultIcon subkey.
-        Dim Shellk As RegistryKey = k.OpenSubKey(FileType, True).CreateSubKey("DefaultIcon")
+        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType, True), Shellk As RegistryKey = TypeKey.CreateSubKey("DefaultIcon")
         Shellk.SetValue("", Icon)
+        Shellk.Close() : TypeKey.Close()
     End Sub
 End Class
 End Namespace

@@ -84,18 +84,19 @@ Namespace CustomControls.ImageGallery
 
                 Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(fi.FullName)
                 ' Width is fixed at 100 and height scales with it, e.g. 800x600 gives 600 / (800 /
-                ' 100) = 75.
+                ' 100) = 75. An image taller than it is wide is fitted to 100 high instead, so its
+                ' caption keeps 50px.
                 Dim thumb As System.Drawing.Image, g As System.Drawing.Graphics, w As Integer = 100, h As Integer = img.Height / (img.Width / w)
                 Dim bmp As System.Drawing.Bitmap, size As System.Drawing.RectangleF
                 Dim brush As System.Drawing.Drawing2D.LinearGradientBrush
                 Dim pen As System.Drawing.Pen, font As System.Drawing.Font, stringformat As System.Drawing.StringFormat, solidbrush As System.Drawing.SolidBrush
 
 
-                thumb = img.GetThumbnailImage(w, h, Nothing, Nothing)
+                thumb = img.GetThumbnailImage(If(h > w, CInt(img.Width / (img.Height / w)), w), Math.Min(h, w), Nothing, Nothing)
                 img.Dispose()
 
-                ' The canvas height is always 150 (w * 1.5), whatever h is. The strip below the
-                ' thumbnail, 75px for a 75px thumbnail, holds the caption.
+                ' The canvas height is always 150 (w * 1.5). The strip below the thumbnail, 75px for
+                ' a 75px thumbnail, holds the caption.
                 bmp = New System.Drawing.Bitmap(thumb.Width, CInt(w * 1.5))
                 g = System.Drawing.Graphics.FromImage(bmp)
                 g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias
