@@ -30,6 +30,23 @@ Public Class ScreenGrabTests
         Return C
     End Function
 
+    ''' <summary>
+    ''' Acts once on the first open form that Match picks, looking every 100 ms, so that a modal
+    ''' form shown by the call that follows can be driven.
+    ''' </summary>
+    Private Shared Function WhenOpen(ByVal Match As Func(Of Form, Boolean), ByVal Act As Action(Of Form)) As Timer
+        Dim T As New Timer With {.Interval = 100}
+        AddHandler T.Tick,
+            Sub()
+                Dim Found As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Match)
+                If Found Is Nothing Then Exit Sub
+                T.Stop()
+                Act(Found)
+            End Sub
+        T.Start()
+        Return T
+    End Function
+
     Private Shared Sub Mouse(ByVal C As Canvas2, ByVal Kind As String, ByVal X As Integer, ByVal Y As Integer)
         ' Lets the canvas paint first: the handles of a selected item are placed as it is drawn.
         Application.DoEvents()
@@ -209,19 +226,11 @@ Public Class ScreenGrabTests
         Dim D As DrawableComment = Assert.IsType(Of DrawableComment)(C.Pic.SelectedDrawable)
         Assert.Equal(2, C.Pic.Drawables.Count)
 
-        Dim Prompt As New Timer With {.Interval = 200}
-        AddHandler Prompt.Tick,
-            Sub()
-                For Each F As Form In Application.OpenForms
-                    If TypeOf F Is TextPrompt Then
-                        Prompt.Stop()
-                        CType(F, TextPrompt).EnteredText = "Look here"
-                        CType(F, TextPrompt).BtnSave.PerformClick()
-                        Exit For
-                    End If
-                Next
-            End Sub
-        Prompt.Start()
+        WhenOpen(Function(F) TypeOf F Is TextPrompt,
+            Sub(F)
+                CType(F, TextPrompt).EnteredText = "Look here"
+                CType(F, TextPrompt).BtnSave.PerformClick()
+            End Sub)
         Key(C, Keys.Enter)
         Assert.Equal("Look here", D.Text)
 
@@ -347,17 +356,12 @@ Public Class ScreenGrabTests
         Dim C As Canvas2 = NewCanvas()
         ' A folder that does not exist: the reason is shown, and the canvas stays open.
         Dim Shown As String = Nothing
-        Dim Closer As New Timer With {.Interval = 100}
-        AddHandler Closer.Tick,
-            Sub()
-                Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(F) F.GetType.Name = "MessageBoxForm")
-                If Box Is Nothing Then Exit Sub
-                Closer.Stop()
+        Dim Closer As Timer = WhenOpen(Function(F) F.GetType.Name = "MessageBoxForm",
+            Sub(Box)
                 ' Mono's message box keeps its text in this field.
                 Shown = CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
                 Box.Close()
-            End Sub
-        Closer.Start()
+            End Sub)
         CallPrivate(C, "SaveScreenshot", IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString, "shot.png"))
         Closer.Dispose()
         Assert.False(C.IsDisposed)
@@ -376,16 +380,11 @@ Public Class ScreenGrabTests
         ' Through the menu's dialog: the name is typed and Open clicked, and the canvas closes too.
         C = NewCanvas()
         Path = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".bmp")
-        Dim Picker As New Timer With {.Interval = 100}
-        AddHandler Picker.Tick,
-            Sub()
-                Dim Dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(F) F.Text = "Save screenshot...")
-                If Dialog Is Nothing Then Exit Sub
-                Picker.Stop()
+        Dim Picker As Timer = WhenOpen(Function(F) F.Text = "Save screenshot...",
+            Sub(Dialog)
                 Dialog.Controls.OfType(Of ComboBox).First(Function(B) B.Text = "Screenshot").Text = Path
                 CType(Dialog.AcceptButton, Button).PerformClick()
-            End Sub
-        Picker.Start()
+            End Sub)
         C.MISaveToFile.PerformClick()
         Picker.Dispose()
         Application.DoEvents()
@@ -449,20 +448,16 @@ Public Class ScreenGrabTests
         NewCanvas().Close()
 
         Dim Listed As String() = Nothing
-        Dim Driver As New Timer With {.Interval = 200}
-        AddHandler Driver.Tick,
-            Sub()
-                Dim F As LoadScreenshotForm = Application.OpenForms.OfType(Of LoadScreenshotForm).FirstOrDefault
-                If F Is Nothing Then Exit Sub
-                Driver.Stop()
+        WhenOpen(Function(Found) TypeOf Found Is LoadScreenshotForm,
+            Sub(Found)
+                Dim F As LoadScreenshotForm = CType(Found, LoadScreenshotForm)
                 Dim Items As FilePreview() = F.PnlFiles.Controls.Cast(Of FilePreview).ToArray
                 Listed = Items.Select(Function(I) I.FileName).ToArray
                 Assert.True(Items(0).IsSelected)
                 CallPrivate(Items(1), "OnClick", EventArgs.Empty)
                 Assert.True(Items(1).IsSelected AndAlso Not Items(0).IsSelected)
                 F.BtnOkay.PerformClick()
-            End Sub
-        Driver.Start()
+            End Sub)
         Main.ShowFileList()
 
         Dim Files As IO.FileInfo() = SavedDocuments.OrderByDescending(Function(F) F.LastWriteTime).ToArray
