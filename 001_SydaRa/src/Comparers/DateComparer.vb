@@ -7,15 +7,15 @@ Public Class DateComparer
 
     Public Overridable Function Compare(ByVal X As Object, ByVal Y As Object) As Integer Implements System.Collections.IComparer.Compare
 
-        Dim z As ListViewItem = CType(X, ListViewItem)
-        Dim y1 As ListViewItem = CType(Y, ListViewItem)
-        Dim x1 As Date = SydaRa.Conversion.ToDate(z.SubItems(Me.SortColumn).Text)
-        Dim y2 As Date = SydaRa.Conversion.ToDate(y1.SubItems(Me.SortColumn).Text)
+        Dim XItem As ListViewItem = CType(X, ListViewItem)
+        Dim YItem As ListViewItem = CType(Y, ListViewItem)
+        Dim XDate As Date = SydaRa.Conversion.ToDate(XItem.SubItems(Me.SortColumn).Text)
+        Dim YDate As Date = SydaRa.Conversion.ToDate(YItem.SubItems(Me.SortColumn).Text)
 
         If Me.SortOrder = SortOrder.Ascending Then
-            Return Date.Compare(x1, y2)
+            Return Date.Compare(XDate, YDate)
         Else
-            Return Date.Compare(y2, x1)
+            Return Date.Compare(YDate, XDate)
         End If
 
     End Function

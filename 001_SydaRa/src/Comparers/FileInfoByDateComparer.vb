@@ -8,15 +8,15 @@ Public Class FileInfoByDateComparer
 
     Public Overridable Function Compare(ByVal X As Object, ByVal Y As Object) As Integer Implements System.Collections.IComparer.Compare
 
-        Dim z As FileInfo = CType(X, FileInfo)
-        Dim y1 As FileInfo = CType(Y, FileInfo)
-        Dim x1 As Date = z.LastWriteTime
-        Dim y2 As Date = y1.LastWriteTime
+        Dim XFile As FileInfo = CType(X, FileInfo)
+        Dim YFile As FileInfo = CType(Y, FileInfo)
+        Dim XDate As Date = XFile.LastWriteTime
+        Dim YDate As Date = YFile.LastWriteTime
 
         If Me.SortOrder = SortOrder.Ascending Then
-            Return Date.Compare(x1, y2)
+            Return Date.Compare(XDate, YDate)
         Else
-            Return Date.Compare(y2, x1)
+            Return Date.Compare(YDate, XDate)
         End If
 
     End Function

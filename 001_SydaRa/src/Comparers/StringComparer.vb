@@ -7,15 +7,15 @@ Public Class StringComparer
 
     Public Overridable Function Compare(ByVal X As Object, ByVal Y As Object) As Integer Implements System.Collections.IComparer.Compare
 
-        Dim i As ListViewItem = CType(X, ListViewItem)
-        Dim s As ListViewItem = CType(Y, ListViewItem)
-        Dim _x As String = SydaRa.Conversion.ToText(i.SubItems(Me.SortColumn).Text)
-        Dim _y As String = SydaRa.Conversion.ToText(s.SubItems(Me.SortColumn).Text)
+        Dim XItem As ListViewItem = CType(X, ListViewItem)
+        Dim YItem As ListViewItem = CType(Y, ListViewItem)
+        Dim XText As String = SydaRa.Conversion.ToText(XItem.SubItems(Me.SortColumn).Text)
+        Dim YText As String = SydaRa.Conversion.ToText(YItem.SubItems(Me.SortColumn).Text)
 
         If Me.SortOrder = SortOrder.Ascending Then
-            Return String.Compare(_x, _y)
+            Return String.Compare(XText, YText)
         Else
-            Return String.Compare(_y, _x)
+            Return String.Compare(YText, XText)
         End If
 
 
