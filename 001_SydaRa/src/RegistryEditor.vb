@@ -24,15 +24,15 @@ Public Class RegistryEditor
 
         Me.ApplicationName = ApplicationName
 
-        Dim obj As RegistryKey
+        Dim objRegistryKey As RegistryKey
         Try
-            obj = Registry.LocalMachine.OpenSubKey(Me.KeyPath)
-            If obj Is Nothing Then obj = Registry.LocalMachine.CreateSubKey(Me.KeyPath)
+            objRegistryKey = Registry.LocalMachine.OpenSubKey(Me.KeyPath)
+            If objRegistryKey Is Nothing Then objRegistryKey = Registry.LocalMachine.CreateSubKey(Me.KeyPath)
         Catch ex As Exception
             Throw New Exception("Error creating registry hierarchy. Please ensure you " & _
             "are running this application with full administrator priviliges. " & ex.ToString)
         Finally
-            If obj IsNot Nothing Then obj.Close()
+            If objRegistryKey IsNot Nothing Then objRegistryKey.Close()
         End Try
     End Sub
 
