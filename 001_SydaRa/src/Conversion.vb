@@ -35,7 +35,7 @@ Public Class Conversion
     End Function
 
     Public Shared Function ToText(ByVal Obj As Object) As String
-        If Obj Is Nothing OrElse Obj.GetType is GetType(DBnull) then
+        If Obj Is Nothing OrElse Obj.GetType Is GetType(DBNull) Then
             Return ""
         Else
             Return CStr(Obj)

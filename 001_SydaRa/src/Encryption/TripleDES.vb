@@ -41,8 +41,7 @@ Public Class TripleDES
         Dim outputBytes(CInt(ms.Length - 1)) As Byte
         ms.Read(outputBytes, 0, CInt(ms.Length))
         cs.Close()
-        Dim utf82 As New System.Text.UTF8Encoding
-        Return utf82.GetString(outputBytes)
+        Return utf8.GetString(outputBytes)
     End Function
 
 End Class

@@ -23,10 +23,10 @@ Namespace Objects
       End If
 
       Dim Ms As New MemoryStream
-      xSer.Serialize(CType(Ms, Stream), MyObject)
+      xSer.Serialize(Ms, MyObject)
       ' The stream is rewound so that Load reads from the first byte.
-      Ms.Seek(0, 0)
-      xDoc.Load(CType(Ms, Stream))
+      Ms.Seek(0, SeekOrigin.Begin)
+      xDoc.Load(Ms)
       Ms.Close()
       Ms = Nothing
       xSer = Nothing
@@ -58,7 +58,7 @@ Namespace Objects
 
         Dim ms As MemoryStream = New MemoryStream
         bmpImage = New Bitmap(sImagePath)
-        bmpImage.Save(CType(ms, Stream), System.Drawing.Imaging.ImageFormat.Png)
+        bmpImage.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
         Dim strImage As String = Convert.ToBase64String(ms.ToArray)
         ms.Flush()
         ms.Close()
@@ -75,7 +75,7 @@ Namespace Objects
     Public Shared Function BitmapToString(ByVal bImage As Bitmap) As String
       Try
         Dim ms As MemoryStream = New MemoryStream
-        bImage.Save(CType(ms, Stream), System.Drawing.Imaging.ImageFormat.Png)
+        bImage.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
         Dim bytImage() As Byte = ms.ToArray()
         ms.Close()
         Dim strImage As String = System.Convert.ToBase64String(bytImage)
@@ -94,7 +94,7 @@ Namespace Objects
       Try
         Dim ms As MemoryStream = New MemoryStream(System.Convert.FromBase64String(sImageData))
         Dim bImage As Bitmap
-        Using Decoded As Image = Bitmap.FromStream(CType(ms, Stream))
+        Using Decoded As Image = Bitmap.FromStream(ms)
           bImage = New Bitmap(Decoded)
         End Using
         ms.Close()
