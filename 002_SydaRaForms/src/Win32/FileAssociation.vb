@@ -12,48 +12,42 @@ Public Class FileAssociation
         Me.FileType = FileType
     End Sub
     Public Sub SetExtension(ByVal Extension As String)
-        Dim k = Registry.ClassesRoot
         ' The extension's default value points to the FileType key.
-        Dim Ext As RegistryKey = k.CreateSubKey(Extension)
+        Dim Ext As RegistryKey = Registry.ClassesRoot.CreateSubKey(Extension)
         Ext.SetValue("", FileType)
         Ext.Close()
     End Sub
     Public Sub SetDescription(ByVal Description As String)
-        Dim k = Registry.ClassesRoot
-        Dim Old As RegistryKey = k.CreateSubKey(FileType)
-        Old.SetValue("", Description)
-        Old.Close()
+        Dim TypeKey As RegistryKey = Registry.ClassesRoot.CreateSubKey(FileType)
+        TypeKey.SetValue("", Description)
+        TypeKey.Close()
     End Sub
     Public Sub AddAction(ByVal Verb As String, ByVal ActionDescription As String)
-        Dim k = Registry.ClassesRoot
         ' The FileType key must already exist, so call SetDescription first. Otherwise OpenSubKey
         ' returns Nothing and this throws.
-        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType, True), Shell As RegistryKey = TypeKey.CreateSubKey("Shell")
-        Dim Old As RegistryKey = Shell.CreateSubKey(Verb)
-        Old.SetValue("", ActionDescription)
-        Old.Close() : Shell.Close() : TypeKey.Close()
+        Dim TypeKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(FileType, True), Shell As RegistryKey = TypeKey.CreateSubKey("Shell")
+        Dim VerbKey As RegistryKey = Shell.CreateSubKey(Verb)
+        VerbKey.SetValue("", ActionDescription)
+        VerbKey.Close() : Shell.Close() : TypeKey.Close()
     End Sub
     Public Sub SetExtensionCommandLine(ByVal Command As String, ByVal CommandLine As String, Optional ByVal Name As String = "")
-        Dim k = Registry.ClassesRoot
         ' The verb must be added with AddAction first. An empty Name writes the default value.
-        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType), Shell As RegistryKey = TypeKey.OpenSubKey("Shell")
-        Dim Verb As RegistryKey = Shell.OpenSubKey(Command, True), Comm As RegistryKey = Verb.CreateSubKey("Command")
-        Comm.SetValue(Name, CommandLine)
-        Comm.Close() : Verb.Close() : Shell.Close() : TypeKey.Close()
+        Dim TypeKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(FileType), Shell As RegistryKey = TypeKey.OpenSubKey("Shell")
+        Dim VerbKey As RegistryKey = Shell.OpenSubKey(Command, True), CommandKey As RegistryKey = VerbKey.CreateSubKey("Command")
+        CommandKey.SetValue(Name, CommandLine)
+        CommandKey.Close() : VerbKey.Close() : Shell.Close() : TypeKey.Close()
 
     End Sub
     Public Sub SetDefaultAction(ByVal Verb As String)
-        Dim k = Registry.ClassesRoot
-        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType), Shell As RegistryKey = TypeKey.OpenSubKey("Shell", True)
+        Dim TypeKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(FileType), Shell As RegistryKey = TypeKey.OpenSubKey("Shell", True)
         Shell.SetValue("", Verb)
         Shell.Close() : TypeKey.Close()
     End Sub
     Public Sub SetDefaultIcon(ByVal Icon As String)
-        Dim k = Registry.ClassesRoot
         ' The icon is the default value of the type's DefaultIcon subkey.
-        Dim TypeKey As RegistryKey = k.OpenSubKey(FileType, True), Shellk As RegistryKey = TypeKey.CreateSubKey("DefaultIcon")
-        Shellk.SetValue("", Icon)
-        Shellk.Close() : TypeKey.Close()
+        Dim TypeKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(FileType, True), IconKey As RegistryKey = TypeKey.CreateSubKey("DefaultIcon")
+        IconKey.SetValue("", Icon)
+        IconKey.Close() : TypeKey.Close()
     End Sub
 End Class
 End Namespace
