@@ -1,24 +1,24 @@
 Public Module Library
 
 
-    Public Function LoadCursor(ByVal Ass As System.Reflection.Assembly, ByVal FileName As String) As Cursor
+    Public Function LoadCursor(ByVal Assembly As System.Reflection.Assembly, ByVal FileName As String) As Cursor
 
 
         ' The resource name is the assembly name, a dot, then FileName; for assembly "App" and
         ' "Drag.cur" it reads "App.Drag.cur".
-        FileName = Ass.GetName.Name & "." & FileName
+        FileName = Assembly.GetName.Name & "." & FileName
 
-        Dim Str As System.IO.Stream
+        Dim ResourceStream As System.IO.Stream
         Try
-            Str = Ass.GetManifestResourceStream(FileName)
-            Return New Cursor(Str)
+            ResourceStream = Assembly.GetManifestResourceStream(FileName)
+            Return New Cursor(ResourceStream)
         Catch
             ' Any failure, including a missing resource that yields no stream, ends up as this
             ' exception.
             Throw New Exception("No cursor could be found at " & FileName)
         Finally
-            If Not IsNothing(Str) Then
-                Str.Close()
+            If Not IsNothing(ResourceStream) Then
+                ResourceStream.Close()
             End If
         End Try
 
@@ -50,7 +50,7 @@ Public Module Library
     End Function
 
     Public Function MDACInstalled() As Boolean
-        Return ((MDACVersion() >= 2.6))
+        Return MDACVersion() >= 2.6
     End Function
 
 End Module

@@ -107,7 +107,6 @@ Public Class Settings
           Dim Value As String = ""
           'Setting name:
           Dim SettingName As String = S.ToString()
-          Dim miscString As String
           Dim xNode As XmlNode
           Dim XChild As XmlNode
           ' Only direct children of the root are searched, and the first element with a
@@ -117,11 +116,10 @@ Public Class Settings
           For Each XChild In xNode.ChildNodes
                Select Case XChild.Name
                     Case SettingName
-                         miscString = XChild.InnerText()
                          ' A setting that exists with empty text returns "", not
                          ' DefaultValue. The default is used only when no element has that
                          ' name.
-                         Value = "" & miscString
+                         Value = "" & XChild.InnerText()
                          'Out of loop:
                          GoTo Finish
                     Case Else

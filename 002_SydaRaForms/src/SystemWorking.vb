@@ -97,12 +97,12 @@ Public Class SystemWorking
                 ' alpha stays between 105 and 255.
                 Dim m As Integer = Max + 3
                 Dim d As Integer = Math.Abs(m - I)
-                Dim Apha As Integer = 255 - (d * 50)
+                Dim Alpha As Integer = 255 - (d * 50)
                 Dim PB As New PathGradientBrush(PA)
-                PB.CenterColor = Color.FromArgb(Apha, 255, 255, 255)
-                PB.SurroundColors = New Color() {Color.FromArgb(Apha, 98, 165, 53)}
+                PB.CenterColor = Color.FromArgb(Alpha, 255, 255, 255)
+                PB.SurroundColors = New Color() {Color.FromArgb(Alpha, 98, 165, 53)}
                 pevent.Graphics.FillPath(PB, PA)
-                Dim BorderPen As New System.Drawing.Pen(Color.FromArgb(Apha, 150, 150, 150), 1)
+                Dim BorderPen As New System.Drawing.Pen(Color.FromArgb(Alpha, 150, 150, 150), 1)
                 pevent.Graphics.DrawPath(BorderPen, PA)
 
                 BorderPen.Dispose()

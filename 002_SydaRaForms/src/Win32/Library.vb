@@ -27,11 +27,11 @@ Public Class Library
 
             If AllProcess.Length > 1 Then
                 Dim Window As IntPtr
-                Dim j As Process = Process.GetCurrentProcess
+                Dim ThisProcess As Process = Process.GetCurrentProcess
                 Dim i As Integer = 0
                 ' Skips this process if it is listed first. With several copies, the first other
                 ' entry is used.
-                If AllProcess(0).Id = j.Id Then i = 1
+                If AllProcess(0).Id = ThisProcess.Id Then i = 1
                 Window = AllProcess(i).MainWindowHandle
                 ' A minimised window is restored before activation.
                 If IsIconic(Window) Then
