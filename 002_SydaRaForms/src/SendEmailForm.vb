@@ -62,13 +62,13 @@ Partial Public Class SendEmailForm
         Dim i As Integer
         Dim Checklist As New ArrayList
         Dim UnFilteredRecipient As String = DrpRecipient.Text
-        Dim str As String
-        Dim s As String
+        Dim Recipient As String
+        Dim Recipients As String
 
         ' Blank entries are dropped; the others are not trimmed, and duplicates are dropped only
         ' when they match exactly. So "a; a" gives "a" and " a".
-        For Each str In UnFilteredRecipient.Split(New Char() {";"c, ","c, ControlChars.Cr})
-            If str.Trim <> "" And (Not Checklist.Contains(str)) Then Checklist.Add(str)
+        For Each Recipient In UnFilteredRecipient.Split(New Char() {";"c, ","c, ControlChars.Cr})
+            If Recipient.Trim <> "" And (Not Checklist.Contains(Recipient)) Then Checklist.Add(Recipient)
         Next
 
         sb = New Text.StringBuilder(ControlChars.NewLine, 100, True)
@@ -97,23 +97,23 @@ Partial Public Class SendEmailForm
             ' SmtpServer is a shared property and applies to every send in the process.
             SmtpMail.SmtpServer = TxtSMTP.Text
             i = 0
-            For Each str In Checklist
+            For Each Recipient In Checklist
                 i += 1
-                LblMessage.Text = "Sending to " & str & " (" & i & "/" & Checklist.Count & ")"
+                LblMessage.Text = "Sending to " & Recipient & " (" & i & "/" & Checklist.Count & ")"
                 ' Lets the progress label repaint. BtnOK stays disabled meanwhile to block a
                 ' second click.
                 Application.DoEvents()
-                Dim ma As System.Web.Mail.MailMessage = New System.Web.Mail.MailMessage
-                ma.To = str
-                ma.From = TxtFrom.Text
-                ma.Subject = TxtSubject.Text
-                ma.Body = Body
-                ma.BodyFormat = MailFormat.Html
+                Dim Message As System.Web.Mail.MailMessage = New System.Web.Mail.MailMessage
+                Message.To = Recipient
+                Message.From = TxtFrom.Text
+                Message.Subject = TxtSubject.Text
+                Message.Body = Body
+                Message.BodyFormat = MailFormat.Html
                 ' The same attachment objects are added to every recipient's message.
                 For Each attach As System.Web.Mail.MailAttachment In Attachments
-                    ma.Attachments.Add(attach)
+                    Message.Attachments.Add(attach)
                 Next
-                SmtpMail.Send(ma)
+                SmtpMail.Send(Message)
             Next
 
             LblMessage.Text = "Message sent"
@@ -132,33 +132,31 @@ Partial Public Class SendEmailForm
         End Try
 
         ' Remove dupes
-        s = ""
-        For Each str In DrpRecipient.Items
-            str = Trim(str).ToLower
+        Recipients = ""
+        For Each Recipient In DrpRecipient.Items
+            Recipient = Trim(Recipient).ToLower
             ' History entries are lowercased. An entry is skipped if it is already kept as a
             ' whole address.
-            If str <> "" AndAlso (s & ";").IndexOf(";" & str & ";") = -1 Then s &= ";" & str
+            If Recipient <> "" AndAlso (Recipients & ";").IndexOf(";" & Recipient & ";") = -1 Then Recipients &= ";" & Recipient
         Next
 
         ' Place recently used addresses first
-        For Each str In Checklist
-            str = Trim(str).ToLower
+        For Each Recipient In Checklist
+            Recipient = Trim(Recipient).ToLower
             ' Each address just sent is taken out of the history as a whole entry and put in
             ' front, so the last one sent ends up first. For example, ";a;b" with b sent gives
             ' "b;;a;", and the steps below turn that into "b;a".
-            s = str & (";" & s & ";").Replace(";" & str & ";", ";")
+            Recipients = Recipient & (";" & Recipients & ";").Replace(";" & Recipient & ";", ";")
         Next
 
-        Dim s2 As String
-        s2 = s.Replace(";;", ";")
-        s = s2.TrimStart(New Char() {";"c})
+        Recipients = Recipients.Replace(";;", ";").TrimStart(New Char() {";"c})
 
-        s = s.TrimEnd(New Char() {";"c})
+        Recipients = Recipients.TrimEnd(New Char() {";"c})
 
         Try
             ' Handlers run synchronously, so their exceptions are caught here. The mail has
             ' already gone, so Success is still set.
-            RaiseEvent SettingsChanged(TxtFrom.Text, TxtSubject.Text, TxtSignature.Text, TxtSMTP.Text, s)
+            RaiseEvent SettingsChanged(TxtFrom.Text, TxtSubject.Text, TxtSignature.Text, TxtSMTP.Text, Recipients)
         Catch ex As Exception
             MsgBox("The email was sent, however the settings could not be saved (" & ex.Message & ")", , "Email")
         End Try
