@@ -34,9 +34,9 @@ Partial Public Class Canvas2
         Set(ByVal Value As DrawablePicture.PenStates)
             Me._PenState = Value
             Select Case Value
-                Case DrawablePicture.PenStates.Pen
+                Case DrawablePicture.PenStates.pen
                     Me.PBCanvas.Cursor = SydaRa.Forms.Library.LoadCursor(Me.GetType.Assembly, "pen.cur")
-                Case DrawablePicture.PenStates.Marquee
+                Case DrawablePicture.PenStates.marquee
                     Me.PBCanvas.Cursor = SydaRa.Forms.Library.LoadCursor(Me.GetType.Assembly, "cross.cur")
                 Case DrawablePicture.PenStates.comment
                     Me.PBCanvas.Cursor = SydaRa.Forms.Library.LoadCursor(Me.GetType.Assembly, "text2.cur")
@@ -421,10 +421,10 @@ Partial Public Class Canvas2
                                 End Try
                                 D.Font = NewFont
 
-                            Case DrawablePicture.PenStates.Marquee
+                            Case DrawablePicture.PenStates.marquee
                                 D = New DrawableMarquee(e.X, e.Y, e.X, e.Y)
                                 DirectCast(D, DrawableMarquee).SelectionType = Me.DefaultSelectionType
-                            Case DrawablePicture.PenStates.Pen
+                            Case DrawablePicture.PenStates.pen
                                 D = New DrawablePen(e.X, e.Y, e.X, e.Y, Color.Red.ToArgb)
                             Case DrawablePicture.PenStates.zoom
                                 D = New DrawableZoom(e.X, e.Y, e.X, e.Y)
@@ -839,10 +839,10 @@ Partial Public Class Canvas2
                 Me.MIFullScreen.Checked = False
             End If
 
-            Me.MIMarquee.Checked = (Me.PenState = DrawablePicture.PenStates.Marquee)
+            Me.MIMarquee.Checked = (Me.PenState = DrawablePicture.PenStates.marquee)
             Me.MIZoom.Checked = (Me.PenState = DrawablePicture.PenStates.zoom)
             Me.MIDraw.Checked = (Me.PenState = DrawablePicture.PenStates.comment)
-            Me.MIPen.Checked = (Me.PenState = DrawablePicture.PenStates.Pen)
+            Me.MIPen.Checked = (Me.PenState = DrawablePicture.PenStates.pen)
 
         Catch Ex As Exception
             Trace.WriteLine(Ex.ToString)
@@ -968,7 +968,7 @@ Partial Public Class Canvas2
     End Sub
 
     Private Sub MICrop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MIMarquee.Click
-        Me.PenState = DrawablePicture.PenStates.Marquee
+        Me.PenState = DrawablePicture.PenStates.marquee
     End Sub
 
     Private Sub FrmToolbox_ChangeTool(ByVal NewState As DrawablePicture.PenStates) Handles FrmToolbox.ChangeTool
@@ -1236,7 +1236,7 @@ Partial Public Class Canvas2
     End Sub
 
     Private Sub MIPen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MIPen.Click
-        Me.PenState = DrawablePicture.PenStates.Pen
+        Me.PenState = DrawablePicture.PenStates.pen
     End Sub
 
     Private Sub MIBringToFront_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MIBringToFront.Click

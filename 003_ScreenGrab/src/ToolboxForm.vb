@@ -18,7 +18,7 @@ Partial Public Class ToolboxForm
     End Sub
 
     Private Sub BtnMarquee_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMarquee.Click
-        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Marquee)
+        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.marquee)
     End Sub
 
     Private Sub BtnComment_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnComment.Click
@@ -26,7 +26,7 @@ Partial Public Class ToolboxForm
     End Sub
 
     Private Sub BtnPen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPen.Click
-        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Pen)
+        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.pen)
     End Sub
 
     Private Sub BtnUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnUndo.Click
@@ -48,6 +48,6 @@ Partial Public Class ToolboxForm
     ''' Zoom is a tool state like Marquee, so it goes through ChangeTool rather than its own event.
     ''' </summary>
     Private Sub BtnZoom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnZoom.Click
-        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.Zoom)
+        RaiseEvent ChangeTool(SydaRa.Graphics.Drawable.DrawablePicture.PenStates.zoom)
     End Sub
 End Class
