@@ -336,11 +336,11 @@ Partial Public Class Canvas2
         Try
             ' Undo rebuilds a picture of the given type. When it returns Nothing, the current
             ' picture is kept.
-            Dim img As DrawablePicture = CType(Undo.Undo(Me.Pic.GetType), DrawablePicture)
-            If Not img Is Nothing Then
+            Dim Previous As DrawablePicture = CType(Undo.Undo(Me.Pic.GetType), DrawablePicture)
+            If Not Previous Is Nothing Then
                 ' The whole picture is replaced, so any Drawable reference held from before now
                 ' points outside Pic.
-                Me.Pic = img
+                Me.Pic = Previous
                 Me.PBCanvas.Refresh()
             End If
         Catch ex As Exception
@@ -415,7 +415,7 @@ Partial Public Class Canvas2
                                     Dim Font As SerializableFont
                                     doc.LoadXml(FontXml)
                                     Font = DirectCast(Serialization.Deserialize(doc.ChildNodes(0), GetType(SerializableFont)), SerializableFont)
-                                    NewFont = (Font.GetFont)
+                                    NewFont = Font.GetFont
                                 Catch ex As Exception
                                     NewFont = _defaultFont
                                 End Try
@@ -565,7 +565,7 @@ Partial Public Class Canvas2
                                 Dim Font As SerializableFont
                                 doc.LoadXml(FontXml)
                                 Font = DirectCast(Serialization.Deserialize(doc.ChildNodes(0), GetType(SerializableFont)), SerializableFont)
-                                NewFont = (Font.GetFont)
+                                NewFont = Font.GetFont
                             Catch ex As Exception
                                 NewFont = _defaultFont
                             End Try
@@ -695,8 +695,8 @@ Partial Public Class Canvas2
                     Comparer.SortOrder = SortOrder.Ascending
                     Files.Sort(Comparer)
 
-                    Dim fi2 As IO.FileInfo = DirectCast(Files(0), IO.FileInfo)
-                    fi2.Delete()
+                    Dim Oldest As IO.FileInfo = DirectCast(Files(0), IO.FileInfo)
+                    Oldest.Delete()
                 Catch Ex As Exception
                     Trace.WriteLine("Could not delete file: " & Ex.ToString)
                 End Try
@@ -707,8 +707,8 @@ Partial Public Class Canvas2
 
         Try
 
-            Dim Prnt As System.Xml.XmlElement = Doc.CreateElement("screenshot")
-            Doc.AppendChild(Prnt)
+            Dim Root As System.Xml.XmlElement = Doc.CreateElement("screenshot")
+            Doc.AppendChild(Root)
 
             Dim Meta As System.Xml.XmlElement = Doc.CreateElement("metadata")
             Meta.Attributes.Append(Doc.CreateAttribute("whensaved"))
@@ -716,12 +716,12 @@ Partial Public Class Canvas2
             Meta.Attributes.Append(Doc.CreateAttribute("name"))
             ' The date is converted to text using the current culture's format.
             Meta.Attributes("whensaved").Value = Date.Now
-            Prnt.AppendChild(Meta)
+            Root.AppendChild(Meta)
 
             'Store copy of original image so we can retouch
             If Not Me.OriginalImage Is Nothing Then
                 Dim El As Xml.XmlElement = Doc.CreateElement("originalimage")
-                Prnt.AppendChild(El)
+                Root.AppendChild(El)
                 Dim img As New DrawableImg
                 img.Img = Me.OriginalImage
                 Dim xmlImg As Xml.XmlElement = Serialization.Serialize(img, "")
@@ -731,13 +731,13 @@ Partial Public Class Canvas2
             ' The name is set once per picture, to the second, as a 14-digit timestamp. Later
             ' saves of the same picture overwrite that file.
             If Me.Pic.FileName = "" Then
-                Dim s As String = Date.Now.ToString("yyyyMMddHHmmss") & ".fensarex"
-                s = IO.Path.Combine(Main.GetFileSaveDirectory, s)
+                Dim FileName As String = Date.Now.ToString("yyyyMMddHHmmss") & ".fensarex"
+                FileName = IO.Path.Combine(Main.GetFileSaveDirectory, FileName)
 
-                Pic.FileName = s
+                Pic.FileName = FileName
             End If
-            Dim x As Xml.XmlElement = Serialization.Serialize(Me.Pic, "")
-            Prnt.AppendChild(Doc.ImportNode(x, True))
+            Dim xmlPic As Xml.XmlElement = Serialization.Serialize(Me.Pic, "")
+            Root.AppendChild(Doc.ImportNode(xmlPic, True))
 
             Doc.Save(Pic.FileName)
             Doc = Nothing
@@ -1040,37 +1040,37 @@ Partial Public Class Canvas2
 #Region " Save Changes "
 
     Private Sub MISaveToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MISaveToFile.Click
-        Dim d As OpenFileDialog = Nothing
+        Dim Dialog As OpenFileDialog = Nothing
         Try
             ' A file open dialog is used for saving, with CheckFileExists False so a new name can
             ' be typed. DefaultExt adds ".jpg" when no extension is typed.
-            d = New OpenFileDialog
-            d.Filter = "JPG (*.jpg)|*.jpg|GIF (*.gif)|*.gif|PNG (*.png)|*.png|TIFF (*.tiff)|*.tiff|WMF (*.wmf)|*.wmf|BMP (*.bmp)|*.bmp"
-            d.DefaultExt = "jpg"
-            d.CheckFileExists = False
-            d.CheckPathExists = False
-            d.FileName = "Screenshot"
-            d.Multiselect = False
-            d.Title = "Save screenshot..."
+            Dialog = New OpenFileDialog
+            Dialog.Filter = "JPG (*.jpg)|*.jpg|GIF (*.gif)|*.gif|PNG (*.png)|*.png|TIFF (*.tiff)|*.tiff|WMF (*.wmf)|*.wmf|BMP (*.bmp)|*.bmp"
+            Dialog.DefaultExt = "jpg"
+            Dialog.CheckFileExists = False
+            Dialog.CheckPathExists = False
+            Dialog.FileName = "Screenshot"
+            Dialog.Multiselect = False
+            Dialog.Title = "Save screenshot..."
             ' FileOk starts the save, which runs after the dialog closes. Cancelling the dialog
             ' saves nothing and leaves the form open.
-            AddHandler d.FileOk, AddressOf Me.OnFileSelected
+            AddHandler Dialog.FileOk, AddressOf Me.OnFileSelected
 
-            d.ShowDialog(Me)
+            Dialog.ShowDialog(Me)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
             MsgBox("Your file could not be saved: " & ex.Message)
         Finally
-            If Not d Is Nothing Then
-                d.Dispose()
+            If Not Dialog Is Nothing Then
+                Dialog.Dispose()
             End If
         End Try
     End Sub
 
     Private Sub OnFileSelected(ByVal sender As Object, ByVal E As System.ComponentModel.CancelEventArgs)
-        Dim D As OpenFileDialog = DirectCast(sender, OpenFileDialog)
-        Dim FileName As String = D.FileName
-        D.Dispose()
+        Dim Dialog As OpenFileDialog = DirectCast(sender, OpenFileDialog)
+        Dim FileName As String = Dialog.FileName
+        Dialog.Dispose()
         ' An empty name saves nothing and leaves the canvas open.
         If FileName = "" Then
             Exit Sub
@@ -1140,7 +1140,7 @@ Partial Public Class Canvas2
 
                 Try
 
-                    Dim d2 As New DataObject()
+                    Dim ClipboardData As New DataObject()
 
                     If FileName <> "" Then
 
@@ -1171,12 +1171,12 @@ Partial Public Class Canvas2
                         bmp.Save(FileName, format)
                         ' After a file save, the clipboard gets the path as a file drop rather
                         ' than the bitmap. The path is stored with each backslash doubled.
-                        d2.SetData(DataFormats.FileDrop, True, New String() {FileName.Replace("\", "\\")})
+                        ClipboardData.SetData(DataFormats.FileDrop, True, New String() {FileName.Replace("\", "\\")})
                     Else
-                        d2.SetData(DataFormats.Bitmap, True, bmp)
+                        ClipboardData.SetData(DataFormats.Bitmap, True, bmp)
                     End If
                     ' Passing True keeps the data on the clipboard after the application exits.
-                    Clipboard.SetDataObject(d2, True)
+                    Clipboard.SetDataObject(ClipboardData, True)
 
                 Catch ex As Exception When FileName = ""
                     MsgBox("The image could not be saved to the clipboard. Please try again")
@@ -1367,9 +1367,9 @@ Partial Public Class Canvas2
             ' The difference is negative when the canvas is taller than the form; a positive value
             ' means nothing to scroll. With an 800-high form, a 1000-high canvas and Maximum 100,
             ' each unit moves the canvas 2 px, so Value 50 puts Top at -100.
-            Dim Height As Integer = Me.Height - Me.PBCanvas.Height
-            If Height > 0 Then Exit Sub
-            Dim NewScroll As Integer = ToInteger((Height / VScrollBar1.Maximum))
+            Dim HeightDifference As Integer = Me.Height - Me.PBCanvas.Height
+            If HeightDifference > 0 Then Exit Sub
+            Dim NewScroll As Integer = ToInteger(HeightDifference / VScrollBar1.Maximum)
             PBCanvas.Top = NewScroll * VScrollBar1.Value
         Catch Ex As Exception
             Trace.WriteLine("Could not scroll: " & Ex.ToString)
@@ -1400,10 +1400,10 @@ Partial Public Class Canvas2
 
     Private Sub HScrollBar1_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles HScrollBar1.Scroll
         Try
-            Dim Width As Integer = Me.Width - Me.PBCanvas.Width
-            If Width > 0 Then Exit Sub
+            Dim WidthDifference As Integer = Me.Width - Me.PBCanvas.Width
+            If WidthDifference > 0 Then Exit Sub
             ' This uses the same mapping as the vertical bar, with widths.
-            Dim NewScroll As Integer = ToInteger((Width / HScrollBar1.Maximum))
+            Dim NewScroll As Integer = ToInteger(WidthDifference / HScrollBar1.Maximum)
             PBCanvas.Left = NewScroll * HScrollBar1.Value
         Catch Ex As Exception
             Trace.WriteLine("Could not scroll: " & Ex.ToString)

@@ -103,20 +103,20 @@ Module Main
             ' loaded.
             Dim el As Xml.XmlElement = XDoc.SelectSingleNode("screenshot/DrawablePicture")
             Dim dbPicture As SydaRa.Graphics.Drawable.DrawablePicture = SydaRa.Objects.Serialization.Deserialize(el, GetType(SydaRa.Graphics.Drawable.DrawablePicture))
-            Dim origHTML As New SydaRa.Graphics.Drawable.DrawableImg
+            Dim Original As New SydaRa.Graphics.Drawable.DrawableImg
             ' The original image is optional. If it is missing or unreadable, the default
             ' DrawableImg is kept.
             Try
                 el = XDoc.SelectSingleNode("screenshot/originalimage/DrawableImg")
-                origHTML = SydaRa.Objects.Serialization.Deserialize(el, GetType(SydaRa.Graphics.Drawable.DrawableImg))
+                Original = SydaRa.Objects.Serialization.Deserialize(el, GetType(SydaRa.Graphics.Drawable.DrawableImg))
             Catch : End Try
 
             ' The canvas is shown with the original image first, and only then gets the saved
             ' annotations.
-            can = InitialiseCanvas(origHTML.Img)
+            can = InitialiseCanvas(Original.Img)
             can.Pic = dbPicture
 
-            can.OriginalImage = origHTML.Img
+            can.OriginalImage = Original.Img
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)

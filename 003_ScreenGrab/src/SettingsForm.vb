@@ -128,7 +128,7 @@ Public Class SettingsForm
                 Dim fontData As SydaRa.Graphics.Serializable.SerializableFont = New SydaRa.Graphics.Serializable.SerializableFont(Me.LblFont.Font)
                 Dim xmlNode As Xml.XmlElement
                 ' The OuterXml of this element is what the Load handler parses back with LoadXml.
-                xmlNode = SydaRa.Objects.Serialization.Serialize(CType(fontData, Object), "")
+                xmlNode = SydaRa.Objects.Serialization.Serialize(fontData, "")
                 .SetSetting(ScreenGrabSettings.Keys.DocumentFont, xmlNode.OuterXml)
             End With
         Catch err As Exception

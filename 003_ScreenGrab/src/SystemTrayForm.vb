@@ -120,7 +120,7 @@ Public Class SystemTrayForm
     ''' Handles Closing. Dispose here runs the Dispose override, which calls Application.Exit, so
     ''' closing this form always ends the application.
     ''' </summary>
-    Private Sub SystemTrayForm_Closed(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub SystemTrayForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' The tray icon goes first; left to Mono's finalizer, it can keep the process at full CPU.
         SystemTrayIcon.Visible = False
         SystemTrayIcon.Dispose()
