@@ -111,8 +111,7 @@ Namespace Trace
         End Function
 
         Private Sub AddHTML(ByVal HTML As String)
-            Dim Bytes(HTML.Length) As Byte
-            Bytes = System.Text.Encoding.UTF8.GetBytes(HTML)
+            Dim Bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(HTML)
             Me.FS.Write(Bytes, 0, Bytes.Length)
             ' Flushing after each write keeps the file on disk current for readers.
             Me.FS.Flush()
@@ -156,7 +155,6 @@ Namespace Trace
                     RaiseEvent LogFull()
                 End If
             Catch ex As Exception
-                Dim Catch1 As Int32 = 1
             End Try
         End Sub
 
@@ -205,7 +203,6 @@ Namespace Trace
                 Me.FS.Close()
                 System.IO.File.Delete(Me.FileName)
             Catch ex As Exception
-                Dim catch1 As Int32 = 1
             Finally
                 ' Append recreates the deleted file empty, and the HTML header is not written
                 ' again.
@@ -219,7 +216,6 @@ Namespace Trace
                 Dim Info As New System.IO.FileInfo(Me.FileName)
                 Return Info.Length
             Catch ex As Exception
-                Dim catch1 As Int32 = 1
             Finally
                 ' If the length cannot be read, the function returns 0.
                 FS = System.IO.File.Open(Me.FileName, System.IO.FileMode.Append)
@@ -228,8 +224,8 @@ Namespace Trace
 
 #End Region
 
-        Protected Overrides Sub Dispose(ByVal B As Boolean)
-            MyBase.Dispose(B)
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            MyBase.Dispose(disposing)
 
             Try
                 Me.FS.Flush()
@@ -274,7 +270,6 @@ Namespace Trace
                 Return Me._HasError
             End Get
             Set(ByVal Value As Boolean)
-                Dim OldValue As Boolean = Me._HasError
                 Me._HasError = Value
                 ' ErrorFound is raised on every assignment, even when the value does not change,
                 ' so each matching message raises it again.
@@ -306,8 +301,6 @@ Namespace Trace
                     Me.HasError = True
                 End If
             Catch ex As Exception
-                Dim ErrorString As String = ex.ToString
-                ErrorString = ErrorString
             End Try
 
         End Sub
@@ -342,8 +335,8 @@ Namespace Trace
             Return size
         End Function
 
-        Protected Overrides Sub Dispose(ByVal B As Boolean)
-            MyBase.Dispose(B)
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            MyBase.Dispose(disposing)
             Me.Errors.Clear()
         End Sub
 
