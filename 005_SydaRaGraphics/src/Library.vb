@@ -144,17 +144,17 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
     ''' </summary>
     Public Function ReplaceColor(ByRef Img As Bitmap, ByVal Original As Color, ByVal Replace As Color) As Bitmap
         Dim C As Color
-        For LoopVariable As Integer = 0 To Img.Width - 1
-            For LoopVariable_b As Integer = 0 To Img.Height - 1
-                C = Img.GetPixel(LoopVariable, LoopVariable_b)
+        For X As Integer = 0 To Img.Width - 1
+            For Y As Integer = 0 To Img.Height - 1
+                C = Img.GetPixel(X, Y)
 
                 ' Color.Equals also compares the named-colour state, so only Color.Transparent
                 ' itself enables this branch, not an equal ARGB value. Fully transparent pixels
                 ' take Replace whole, including its alpha.
                 If Original.Equals(Color.Transparent) AndAlso C.A = 0 Then
-                    Img.SetPixel(LoopVariable, LoopVariable_b, Replace)
+                    Img.SetPixel(X, Y, Replace)
                 ElseIf (C.R = Original.R AndAlso C.B = Original.B AndAlso C.G = Original.G) Then
-                    Img.SetPixel(LoopVariable, LoopVariable_b, Color.FromArgb(C.A, Replace.R, Replace.G, Replace.B))
+                    Img.SetPixel(X, Y, Color.FromArgb(C.A, Replace.R, Replace.G, Replace.B))
                 End If
             Next
         Next
@@ -173,15 +173,15 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
         ' the bounding box of Path is used, not its shape.
         Dim rBase As New Bitmap(CInt(Br.Width), CInt(Br.Height))
 
-        For LoopVariable As Integer = CInt(Br.Left) To CInt(Br.Left + Br.Width - 1)
-            For LoopVariable_b As Integer = CInt(Br.Top) To CInt(Br.Top + Br.Height - 1)
+        For X As Integer = CInt(Br.Left) To CInt(Br.Left + Br.Width - 1)
+            For Y As Integer = CInt(Br.Top) To CInt(Br.Top + Br.Height - 1)
                 ' Box pixels outside the image stay transparent in the copy.
-                If Img.GetBounds(GraphicsUnit.Pixel).Contains(LoopVariable, LoopVariable_b) Then
-                    Dim C As Color = Img.GetPixel(LoopVariable, LoopVariable_b)
+                If Img.GetBounds(GraphicsUnit.Pixel).Contains(X, Y) Then
+                    Dim C As Color = Img.GetPixel(X, Y)
                     ' The copy is drawn at alpha 50, so each overlay only partly covers what is
                     ' beneath.
                     C = Color.FromArgb(50, C.R, C.G, C.B)
-                    rBase.SetPixel(LoopVariable - Br.Left, LoopVariable_b - Br.Top, C)
+                    rBase.SetPixel(X - Br.Left, Y - Br.Top, C)
                 End If
             Next
         Next
@@ -191,7 +191,7 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
         ' The seed comes from the clock, so repeated calls give different offsets.
         Dim SeedNumber As Int32 = Now.Millisecond
         Dim Generator As New Random(SeedNumber)
-        For LoopVariable As Integer = 0 To Intensity - 1
+        For Pass As Integer = 0 To Intensity - 1
 
             ' Random.Next excludes its upper bound, so offsets run from -3 to 2.
             Dim X As Int32 = Generator.Next(-3, 3) + Br.Left
@@ -219,12 +219,12 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
 
         Dim rBase As New Bitmap(CInt(Br.Width), CInt(Br.Height))
         Dim C As Color
-        For LoopVariable As Integer = CInt(Br.Left) To CInt(Br.Left + Br.Width - 1)
-            For LoopVariable_b As Integer = CInt(Br.Top) To CInt(Br.Top + Br.Height - 1)
-                If Img.GetBounds(GraphicsUnit.Pixel).Contains(LoopVariable, LoopVariable_b) Then
-                    C = Img.GetPixel(LoopVariable, LoopVariable_b)
+        For X As Integer = CInt(Br.Left) To CInt(Br.Left + Br.Width - 1)
+            For Y As Integer = CInt(Br.Top) To CInt(Br.Top + Br.Height - 1)
+                If Img.GetBounds(GraphicsUnit.Pixel).Contains(X, Y) Then
+                    C = Img.GetPixel(X, Y)
                     C = Color.FromArgb(50, C.R, C.G, C.B)
-                    rBase.SetPixel(LoopVariable - Br.Left, LoopVariable_b - Br.Top, C)
+                    rBase.SetPixel(X - Br.Left, Y - Br.Top, C)
                 End If
             Next
         Next
@@ -235,7 +235,7 @@ ByVal inPtXb As Integer, ByVal inPtYb As Integer) As Single
         SeedNumber = Now.Millisecond
 
         Dim Generator As New Random(SeedNumber)
-        For LoopVariable As Integer = 0 To Intensity - 1
+        For Pass As Integer = 0 To Intensity - 1
 
             Dim X As Int32 = Generator.Next(-3, 3) + Br.Left
             Dim Y As Int32 = Generator.Next(-3, 3) + Br.Top
