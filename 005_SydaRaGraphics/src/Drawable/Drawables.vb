@@ -65,7 +65,7 @@ Namespace Drawable
             ' Black dashed outline, 3 wide, shared by the handle and the glass ellipse.
             Dim p As New SydaRa.Graphics.Serializable.SerializablePen(Color.Black, 3)
             p.Pen.DashStyle = Drawing2D.DashStyle.Dash
-            ' Alpha 40 gives a faint dark fill until CreateHandlePath2 replaces it with a
+            ' Alpha 40 gives a faint dark fill until CreateHandlePath replaces it with a
             ' gradient.
             FillBrush = New SolidBrush(Color.FromArgb(40, 0, 0, 0))
             BorderPen = p
@@ -128,7 +128,7 @@ Namespace Drawable
         ''' <summary>
         ''' Restarts from the local handle each call, so transforms never accumulate across redraws.
         ''' </summary>
-        Private Sub CreateHandlePath2(ByVal GlassPath As Drawing2D.GraphicsPath)
+        Private Sub CreateHandlePath(ByVal GlassPath As Drawing2D.GraphicsPath)
             Me.InitializeGraphics()
             Dim tempmatrix As New Drawing2D.Matrix()
 
@@ -159,8 +159,8 @@ Namespace Drawable
             ' 100, pathY1 70.71, lefttopadjust 15, so the handle starts at left+85, top+85.
             boundingcircleradius = Math.Sqrt((glassrect.Width * glassrect.Width) + (glassrect.Height * glassrect.Height))
             pathwidth = glassrect.Width
-            Dim pathX1 As Object = Math.Sqrt((((boundingcircleradius * boundingcircleradius) / 2)))
-            Dim pathY1 As Object = Math.Sqrt((((pathwidth * pathwidth) / 2)))
+            Dim pathX1 As Double = Math.Sqrt(boundingcircleradius * boundingcircleradius / 2)
+            Dim pathY1 As Double = Math.Sqrt(pathwidth * pathwidth / 2)
             Dim lefttopadjust As Integer = CInt((pathX1 - pathY1) / 2)
             minimumx += (pathX1 - lefttopadjust)
             minimumy += (pathX1 - lefttopadjust)
@@ -202,7 +202,7 @@ Namespace Drawable
 
                 ' Order matters: handle first, then the image, then the translucent glass over it,
                 ' then the outline, and the selection highlight last so it stays on top.
-                Me.CreateHandlePath2(EllipsePath)
+                Me.CreateHandlePath(EllipsePath)
                 gr.FillPath(Me.FillBrush, Me.HandlePath)
                 gr.DrawPath(Me.BorderPen.Pen, Me.HandlePath)
 
@@ -256,14 +256,14 @@ Namespace Drawable
         End Function
         Public Overrides Function PointIsOver(ByVal x As Integer, ByVal y As Integer) As DrawablePicture.DrawableState
             ' Hover mirrors TrySelect but leaves CurrentState unchanged.
-            Dim oldstate As DrawablePicture.DrawableState = GetHandle(x, y)
-            If oldstate = DrawablePicture.DrawableState.none Then
+            Dim HoverState As DrawablePicture.DrawableState = GetHandle(x, y)
+            If HoverState = DrawablePicture.DrawableState.none Then
                 If GetBounds.Contains(x, y) Then
-                    oldstate = DrawablePicture.DrawableState.dragging
+                    HoverState = DrawablePicture.DrawableState.dragging
                 End If
             End If
             HighlightEditIcon(x, y)
-            Return oldstate
+            Return HoverState
         End Function
         Public Overrides Sub ScaleToPoint(ByVal x As Integer, ByVal y As Integer)
             ScaleToPointConstant(x, y)
