@@ -311,7 +311,6 @@ Namespace Drawable
             Try
                 For Each AP As ArrowPath In ArrowPaths
                     If AP Is Nothing OrElse AP.GraphicsPath Is Nothing Then
-                        Dim tmp As String = ""
                     Else
                         GPath.AddPath(AP.GraphicsPath, False)
                     End If

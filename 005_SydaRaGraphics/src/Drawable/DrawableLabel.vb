@@ -57,8 +57,7 @@ Namespace Drawable
         MyBase.New()
 
         ' Pen width 3 matches the Medium settings, and Medium is the starting size.
-        Dim newBorderPen As New SerializablePen(Color.Red, 3)
-        Me.BorderPen = newBorderPen
+        Me.BorderPen = New SerializablePen(Color.Red, 3)
         ' ScaleToPoint does nothing here, so changing Width is the only way to resize a marker.
         Me.IsScalable = False
         Me.ShowEditButton = False
@@ -89,19 +88,19 @@ Namespace Drawable
     ''' ----------------------------------------------------------------------------
     Private Sub AddText(ByRef G As System.Drawing.Graphics, ByVal TextRect As Rectangle)
         ' LabelNumber is converted to text implicitly, both for measuring and for drawing.
-        Dim ImgStatusSize As SizeF = G.MeasureString(Me.LabelNumber, Me.Font)
+        Dim TextSize As SizeF = G.MeasureString(Me.LabelNumber, Me.Font)
         ' This centres the text in the circle. For example, a 24x24 rect at (100,100) with text
         ' 10x14 gives left 107 and top 105.
-        Dim ImgStatusLeft As Integer = CInt(TextRect.Left + (TextRect.Width / 2) - ImgStatusSize.Width / 2)
-        Dim ImgStatusTop As Integer = CInt(TextRect.Top + (TextRect.Height / 2) - ImgStatusSize.Height / 2)
+        Dim TextLeft As Integer = CInt(TextRect.Left + (TextRect.Width / 2) - TextSize.Width / 2)
+        Dim TextTop As Integer = CInt(TextRect.Top + (TextRect.Height / 2) - TextSize.Height / 2)
 
         ' This shifts the centred text one pixel to the right.
-        ImgStatusLeft += 1
+        TextLeft += 1
 
         ' The number is drawn in the border colour. The brush is rebuilt on each draw, so it
         ' follows later colour changes.
         Me.FillBrush = New SolidBrush(Color.FromArgb(CInt(Me.BorderPen.ColorARG)))
-        G.DrawString(Me.LabelNumber, Me.Font, Me.FillBrush, ImgStatusLeft, ImgStatusTop)
+        G.DrawString(Me.LabelNumber, Me.Font, Me.FillBrush, TextLeft, TextTop)
     End Sub
     Public Overrides Function GetBounds() As System.Drawing.Rectangle
         Dim rect As New Rectangle(Math.Min(Me.X1, Me.X2), Math.Min(Me.Y1, Me.Y2), Math.Abs(Me.X2 - Me.X1), Math.Abs(Me.Y2 - Me.Y1))

@@ -55,9 +55,8 @@ Namespace Drawable
         Public Function GenerateThumbnail(ByVal Width As Integer, ByVal Height As Integer) As Image
             ' Rendered at virtual-screen size because drawables are placed in screen coordinates;
             ' anything outside that area is lost.
-            Dim w As Integer = SystemInformation.VirtualScreen.Width
             Dim bound As Rectangle = SystemInformation.VirtualScreen
-            Dim bit As New Bitmap(w, bound.Height)
+            Dim bit As New Bitmap(bound.Width, bound.Height)
             Try
                 Dim gr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bit)
                 Me.Draw(gr)

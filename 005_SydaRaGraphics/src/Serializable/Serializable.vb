@@ -19,7 +19,7 @@ Public Class SerializablePen
             If ColorARG = "" Then
                 Result = New Pen(Color.Pink)
             Else
-                Result = New Pen(Color.FromArgb(CInt((ColorARG))))
+                Result = New Pen(Color.FromArgb(CInt(ColorARG)))
             End If
             Result.Width = Width
             Result.DashStyle = DashStyle
