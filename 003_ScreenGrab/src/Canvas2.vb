@@ -21,7 +21,7 @@ Partial Public Class Canvas2
     Private IsRunning As Boolean
     Public OriginalImage As Image
     Private DefaultCommentType As DrawableComment.CommentTypes = DrawableComment.CommentTypes.Arrow
-    Private DefaultSelectionType As DrawableMarquee.SelectionTypes = DrawableMarquee.SelectionTypes.Crop
+    Private DefaultSelectionType As DrawableMarquee.SelectionTypes = DrawableMarquee.SelectionTypes.crop
 
     ''' <summary>
     ''' Setting this also sets the canvas cursor, loaded from the assembly's resources on every
@@ -589,9 +589,9 @@ Partial Public Class Canvas2
                 End Try
             ElseIf Me.Pic.SelectedDrawable.GetType Is GetType(DrawableMarquee) Then
                 Select Case DirectCast(Me.Pic.SelectedDrawable, DrawableMarquee).SelectionType
-                    Case DrawableMarquee.SelectionTypes.Blur
+                    Case DrawableMarquee.SelectionTypes.blur
                         Me.BlurScreenshot(Me.Pic.SelectedDrawable, DirectCast(Me.Pic.Drawables(0), DrawableImg))
-                    Case DrawableMarquee.SelectionTypes.Crop
+                    Case DrawableMarquee.SelectionTypes.crop
                         Me.CropScreenshot(Me.Pic.SelectedDrawable, DirectCast(Me.Pic.Drawables(0), DrawableImg))
                 End Select
             End If
@@ -914,10 +914,10 @@ Partial Public Class Canvas2
                     ' The checks show the default selection type, not the selected marquee's own
                     ' type.
                     Select Case Me.DefaultSelectionType
-                        Case DrawableMarquee.SelectionTypes.Blur
+                        Case DrawableMarquee.SelectionTypes.blur
                             Me.MICropSelection.Checked = False
                             Me.MIBlurSelection.Checked = True
-                        Case DrawableMarquee.SelectionTypes.Crop
+                        Case DrawableMarquee.SelectionTypes.crop
                             Me.MICropSelection.Checked = True
                             Me.MIBlurSelection.Checked = False
                     End Select
@@ -1330,9 +1330,9 @@ Partial Public Class Canvas2
         End If
 
         ' Choosing crop also changes and saves the default, then applies it at once.
-        DirectCast(D, DrawableMarquee).SelectionType = DrawableMarquee.SelectionTypes.Crop
-        Me.DefaultSelectionType = DrawableMarquee.SelectionTypes.Crop
-        Main.Settings.SetSetting(ScreenGrabSettings.Keys.DefaultSelectionType, DrawableMarquee.SelectionTypes.Crop.ToString)
+        DirectCast(D, DrawableMarquee).SelectionType = DrawableMarquee.SelectionTypes.crop
+        Me.DefaultSelectionType = DrawableMarquee.SelectionTypes.crop
+        Main.Settings.SetSetting(ScreenGrabSettings.Keys.DefaultSelectionType, DrawableMarquee.SelectionTypes.crop.ToString)
         RunAction()
     End Sub
 
@@ -1342,9 +1342,9 @@ Partial Public Class Canvas2
             Exit Sub
         End If
 
-        DirectCast(D, DrawableMarquee).SelectionType = DrawableMarquee.SelectionTypes.Blur
-        Me.DefaultSelectionType = DrawableMarquee.SelectionTypes.Blur
-        Main.Settings.SetSetting(ScreenGrabSettings.Keys.DefaultSelectionType, DrawableMarquee.SelectionTypes.Blur.ToString)
+        DirectCast(D, DrawableMarquee).SelectionType = DrawableMarquee.SelectionTypes.blur
+        Me.DefaultSelectionType = DrawableMarquee.SelectionTypes.blur
+        Main.Settings.SetSetting(ScreenGrabSettings.Keys.DefaultSelectionType, DrawableMarquee.SelectionTypes.blur.ToString)
         RunAction()
     End Sub
 
