@@ -28,12 +28,12 @@ Public Class Admin
 
     Public Shared Function GetPageContent(ByVal Context As HttpContext, ByVal URL As String) As String
         Dim ASPX As Net.WebRequest = Net.WebRequest.Create(URL)
-        Dim MainPageStr, SessionID As String
-        MainPageStr = ""
+        Dim CookieName, SessionID As String
+        CookieName = ""
         SessionID = ""
         ' Only when GetSessionCookie returns True are its two outputs sent as a name=value cookie.
-        If ASPSessionVar.GetSessionCookie(Context, MainPageStr, SessionID) = True Then
-            ASPX.Headers.Add("Cookie: " & MainPageStr & "=" & SessionID)
+        If ASPSessionVar.GetSessionCookie(Context, CookieName, SessionID) = True Then
+            ASPX.Headers.Add("Cookie: " & CookieName & "=" & SessionID)
         End If
         Using WebResp As Net.WebResponse = ASPX.GetResponse(), SR As New IO.StreamReader(WebResp.GetResponseStream)
             Return SR.ReadToEnd()

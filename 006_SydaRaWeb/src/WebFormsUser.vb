@@ -82,7 +82,6 @@ Public Class WebFormsUser
         If AuthCookie Is Nothing Then Return Nothing
         If AuthCookie.Value = "" Then Return Nothing
 
-        Dim Response As WebFormsUser = Nothing
         Dim authTicket As System.Web.Security.FormsAuthenticationTicket
 
         If Not AuthCookie Is Nothing Then
@@ -90,8 +89,7 @@ Public Class WebFormsUser
                 authTicket = System.Web.Security.FormsAuthentication.Decrypt(AuthCookie.Value)
                 If authTicket IsNot Nothing AndAlso Not authTicket.Expired AndAlso authTicket.UserData <> "" Then
 
-                    Response = Deserialize(authTicket.UserData, ExpectedType)
-                    Return Response
+                    Return Deserialize(authTicket.UserData, ExpectedType)
                 End If
             End If
         End If

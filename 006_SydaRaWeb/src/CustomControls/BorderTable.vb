@@ -62,8 +62,8 @@ Namespace CustomControls
             Static ItemCounter As Integer = 0
 
             If TypeOf obj Is BorderCell Then
-                Dim s As BorderCell = CType(obj, BorderCell)
-                TableCells.Add(ItemCounter, s)
+                Dim Cell As BorderCell = CType(obj, BorderCell)
+                TableCells.Add(ItemCounter, Cell)
                 ItemCounter += 1
             End If
         End Sub

@@ -179,8 +179,8 @@ Namespace CustomControls.ImageGallery
             Static ItemCounter As Integer = 0
 
             If TypeOf obj Is GalleryItem Then
-                Dim s As GalleryItem = CType(obj, GalleryItem)
-                GalleryItems.Add(ItemCounter, s)
+                Dim Item As GalleryItem = CType(obj, GalleryItem)
+                GalleryItems.Add(ItemCounter, Item)
                 ItemCounter += 1
             End If
         End Sub
@@ -293,33 +293,33 @@ Namespace CustomControls.ImageGallery
         End Function
 
         Private Sub CreateImgPreviewJavascript()
-            Dim bsbjs As New SydaRa.Text.StringBuilder(vbNewLine, 100, True)
-            bsbjs.Append("<script language=javascript>")
+            Dim Script As New SydaRa.Text.StringBuilder(vbNewLine, 100, True)
+            Script.Append("<script language=javascript>")
 
             'Function to change the images src property to a new url
-            bsbjs.Append("function " & JSShowImgFunctionName & "(imgpreviewid, url){")
-            bsbjs.Append("var ImgPreview = document.getElementById(imgpreviewid);")
-            bsbjs.Append("ImgPreview.src=url;")
-            bsbjs.Append("}")
+            Script.Append("function " & JSShowImgFunctionName & "(imgpreviewid, url){")
+            Script.Append("var ImgPreview = document.getElementById(imgpreviewid);")
+            Script.Append("ImgPreview.src=url;")
+            Script.Append("}")
 
             'A Function that will hide any visible thumbnails then display the thumbnails for the group selected
-            bsbjs.Append("function ShowThumbnails(groupnumber){")
-            bsbjs.Append("var s = document.getElementsByTagName('table');")
-            bsbjs.Append("for (var i=0; i<s.length; i++) {")
-            bsbjs.Append("var id = s[i].id;")
-            bsbjs.Append("if (id.indexOf('_imggallerygroup') != -1){")
-            bsbjs.Append("if (id.substring(id.lastIndexOf('_imggallerygroup')) == '_imggallerygroup' + groupnumber){")
-            bsbjs.Append("document.getElementById(id).style.display=""" & """;")
-            bsbjs.Append("} else {")
-            bsbjs.Append("document.getElementById(id).style.display=""none"";")
-            bsbjs.Append("}")
-            bsbjs.Append("}")
-            bsbjs.Append("}")
-            bsbjs.Append("}")
-            bsbjs.Append("</script>")
+            Script.Append("function ShowThumbnails(groupnumber){")
+            Script.Append("var s = document.getElementsByTagName('table');")
+            Script.Append("for (var i=0; i<s.length; i++) {")
+            Script.Append("var id = s[i].id;")
+            Script.Append("if (id.indexOf('_imggallerygroup') != -1){")
+            Script.Append("if (id.substring(id.lastIndexOf('_imggallerygroup')) == '_imggallerygroup' + groupnumber){")
+            Script.Append("document.getElementById(id).style.display=""" & """;")
+            Script.Append("} else {")
+            Script.Append("document.getElementById(id).style.display=""none"";")
+            Script.Append("}")
+            Script.Append("}")
+            Script.Append("}")
+            Script.Append("}")
+            Script.Append("</script>")
             ' Registered under the key "imgpreview", so only the first block registered on a page
             ' is emitted. A second gallery on the same page gets no function of its own.
-            Page.RegisterClientScriptBlock("imgpreview", bsbjs.ToString())
+            Page.RegisterClientScriptBlock("imgpreview", Script.ToString())
         End Sub
 
         <System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")> _
@@ -411,8 +411,8 @@ Namespace CustomControls.ImageGallery
             Static ItemCounter As Integer = 0
 
             If TypeOf obj Is GalleryGroup Then
-                Dim s As GalleryGroup = CType(obj, GalleryGroup)
-                GalleryGroups.Add(ItemCounter, s)
+                Dim Group As GalleryGroup = CType(obj, GalleryGroup)
+                GalleryGroups.Add(ItemCounter, Group)
                 ItemCounter += 1
             End If
         End Sub

@@ -100,8 +100,8 @@ Public Class MainMenu
         ' added to Controls.
         Static i As Integer = 0
         If TypeOf obj Is MenuItem Then
-            Dim k As MenuItem = CType(obj, MenuItem)
-            MenuItems.Add(i, k)
+            Dim Item As MenuItem = CType(obj, MenuItem)
+            MenuItems.Add(i, Item)
             i += 1
         End If
     End Sub
