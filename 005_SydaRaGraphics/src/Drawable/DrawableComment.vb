@@ -310,8 +310,7 @@ Namespace Drawable
             Dim GPath As New GraphicsPath()
             Try
                 For Each AP As ArrowPath In ArrowPaths
-                    If AP Is Nothing OrElse AP.GraphicsPath Is Nothing Then
-                    Else
+                    If AP IsNot Nothing AndAlso AP.GraphicsPath IsNot Nothing Then
                         GPath.AddPath(AP.GraphicsPath, False)
                     End If
                 Next
